@@ -729,7 +729,7 @@ dalej:
 
             nazwa_image = image_2_upload()
             If LCase(nazwa_image) = "false" Then Exit Sub
-            update.only_update_e2(nazwa_image, "E2_mod_WELVIZO.image", True)
+            only_update_e2(nazwa_image, "E2_mod_WELVIZO.image", True)
             Exit Sub
 
         End If
