@@ -15,10 +15,21 @@ Public Class adv_filelist
                     MsgBox(" Wybierz skrypt sh!")
                     Exit Sub
                 End If
-                MsgBox("restore ufs910")
+                komendy_telnet("sh " & quote_sh("/tmp/configurator" & Replace(ListBoxcleainingitems.SelectedItem, "<UFS910>", "")))
+                MsgBox("Przywracanie ustawień E2 zakończone.", MsgBoxStyle.OkOnly, SCmini.tytul_aplikacji)
 
             Else
-                MsgBox("restore pc")
+                ' The "<PC>" folder's archive goes up into the stick's backup folder and is
+                ' unpacked there as the backup's script would.
+                Dim archiwum As String = IO.Directory.GetFiles(Replace(ListBoxcleainingitems.SelectedItem, "<PC>", SCmini.appPath), "*.tar.gz")(0)
+                Dim cel As String = "/tmp/configurator/backup/" & IO.Path.GetFileName(archiwum)
+                komendy_telnet("mkdir /tmp/configurator/backup")
+                If Not upload_file_2_kathrein("ftp://" & My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SCmini", "IP", Nothing) & "/%2f" & Mid(cel, 2), archiwum, "root", "kathrein") Then
+                    MsgBox("Nieudany uplad kopii ustawień E2. Kończę pracę...", MsgBoxStyle.Critical, SCmini.tytul_aplikacji)
+                    Exit Sub
+                End If
+                komendy_telnet(adv_backup_restore.rozpakuj_kopie(cel))
+                MsgBox("Przywracanie ustawień E2 zakończone.", MsgBoxStyle.OkOnly, SCmini.tytul_aplikacji)
 
             End If
         End If
@@ -142,7 +153,7 @@ Public Class adv_filelist
             a = Split(temp_readinfo, vbNewLine, , CompareMethod.Binary)
 
             For i = 1 To a.Length - 2
-                ListBoxcleainingitems.Items.Add("<UFS910>" & "/" & a(i))
+                ListBoxcleainingitems.Items.Add("<UFS910>" & "/backup/" & a(i))
             Next
 
 

@@ -386,4 +386,19 @@ end_telnet:
             Return False
         End If
     End Function
+
+    ''' <summary>
+    ''' Logs in as root to the receiver whose address HKCU\SCmini "IP" holds, runs the commands one
+    ''' after another and ends the session. Returns the answer to the last one, without its prompt.
+    ''' </summary>
+    Public Function komendy_telnet(ByVal ParamArray komendy() As String) As String
+        Dim tel As New MinimalisticTelnet.TelnetConnection(My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SCmini", "IP", Nothing), 23)
+        write_log(translate("Status podłączenia: ", False) & tel.Login("root", "kathrein", 350), True, True)
+        Dim odpowiedz As String = ""
+        For Each komenda As String In komendy
+            odpowiedz = komenda_telnet(komenda, tel, 0, "")
+        Next
+        tel.WriteLine("exit")
+        Return Mid(odpowiedz, 1, InStrRev(odpowiedz, vbLf))
+    End Function
 End Module

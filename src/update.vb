@@ -253,7 +253,7 @@ sprawdz_ip:
 
     End Sub
 
-    Private Function quote_sh(ByVal tekst As String) As String
+    Public Function quote_sh(ByVal tekst As String) As String
         ' Each embedded quote becomes '\'' so the shell sees one literal argument, e.g. it's gives
         ' 'it'\''s'.
         Return "'" & Replace(tekst, "'", "'\''") & "'"
