@@ -10,7 +10,9 @@ Namespace MinimalisticTelnet
 
         Private Function textcleanup(ByVal str As String) As String
 
-
+            ' Must run before the colour, "[0m" and bare ESC removals, because this sequence
+            ' contains all three.
+            str = Replace(str, Chr(27) + "[0;34m--> " + Chr(27) + "[0m", "")
             str = Replace(str, "[0;31m", "")
             str = Replace(str, "[1;31m", "")
             str = Replace(str, "[0;32m", "")
@@ -24,9 +26,6 @@ Namespace MinimalisticTelnet
             str = Replace(str, "[0;37m", "")
             str = Replace(str, "[1;37m", "")
             str = Replace(str, "[1;37m", "")
-            ' Must run before the "[0m" removal and the bare ESC removal, because this sequence
-            ' contains both.
-            str = Replace(str, Chr(27) + "[0;34m--> " + Chr(27) + "[0m", "")
             str = Replace(str, "[0m", "")
             str = Replace(str, "[0;0m", "")
 
