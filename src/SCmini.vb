@@ -612,7 +612,9 @@ dalej:
     Private Sub SCmini_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         Me.Text = tytul_aplikacji
-        appPath = Mid(System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly.GetName.CodeBase), 7)
+        ' GetFullPath leaves a Windows path as it is; under Mono, where Mid leaves the folder relative
+        ' to "/", it makes it absolute, as File.Exists there needs for the "\scmini.ini"-style paths.
+        appPath = System.IO.Path.GetFullPath(Mid(System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly.GetName.CodeBase), 7))
         If System.IO.File.Exists(appPath & "\scmini.ini") Then
             Dim fileReader As System.IO.StreamReader
             fileReader = New System.IO.StreamReader(appPath & "\scmini.ini")
