@@ -13,7 +13,8 @@ Public Class App
     ''' <summary>
     ''' (text the dialog holds, answer), first match wins: a button of a message box, the text typed
     ''' into an input box, or the file chosen in the file dialog; Nothing cancels. A message box with
-    ''' no rule gets OK or Yes, an input box OK on its own text, the file dialog Cancel.
+    ''' no rule gets OK or Yes, an input box OK on its own text, the file dialog Cancel. A rule is
+    ''' used up when a later one holds the same text, so that those answer in turn.
     ''' </summary>
     Public ReadOnly Rules As New List(Of KeyValuePair(Of String, String))
     ''' <summary>The text of every dialog answered, in order.</summary>
@@ -76,6 +77,7 @@ Public Class App
         For Each rule In Rules
             If text IsNot Nothing AndAlso text.Contains(rule.Key) Then
                 answer = rule.Value
+                If Rules.FindLastIndex(Function(r) r.Key = rule.Key) > Rules.IndexOf(rule) Then Rules.Remove(rule)
                 Return True
             End If
         Next

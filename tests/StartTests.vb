@@ -15,6 +15,23 @@ Public Class StartTests
     End Sub
 
     <Fact>
+    Public Sub English_in_scmini_ini_translates_the_buttons()
+        Dim ini As String = Path.Combine(App.Folder, "scmini.ini")
+        Dim translations As String = Path.Combine(App.Folder, "scmini.translations")
+        File.WriteAllText(ini, "EN" & vbCrLf)
+        File.WriteAllText(translations, "LANGS msgEN" & vbLf & vbLf & "msgid ""Wyjście""" & vbLf & "msgEN ""Exit""" & vbLf)
+        Try
+            Using app As New App()
+                Assert.Equal("Exit", app.Main.Buttonexit.Text)
+            End Using
+        Finally
+            File.Delete(ini)
+            File.Delete(translations)
+            LANG.translations_file = ""
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub Exit_closes_the_window()
         Using app As New App()
             app.Start(Sub() app.Main.Buttonexit.PerformClick())
