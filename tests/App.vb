@@ -22,6 +22,9 @@ Public Class App
     Public Main As SCmini
     Private ReadOnly ui As Thread
     Private answering As Boolean
+    Private closed As Boolean
+    ''' <summary>Forms that earlier runs left among the open forms; they are not this run's.</summary>
+    Private ReadOnly stale As List(Of Form) = Application.OpenForms.Cast(Of Form)().ToList()
 
     Public Shared ReadOnly Folder As String = Path.GetDirectoryName(New Uri(GetType(SCmini).Assembly.CodeBase).LocalPath)
 
@@ -46,7 +49,7 @@ Public Class App
     Public Function WaitFor(Of T As Form)(Optional seconds As Integer = 60) As T
         Dim deadline As Date = Now.AddSeconds(seconds)
         Do
-            Dim found As T = Application.OpenForms.OfType(Of T)().FirstOrDefault(Function(f) f.Visible AndAlso f.IsHandleCreated)
+            Dim found As T = Application.OpenForms.OfType(Of T)().FirstOrDefault(Function(f) f.Visible AndAlso f.IsHandleCreated AndAlso Not stale.Contains(f))
             If found IsNot Nothing Then
                 ' Returns once the thread has finished showing it.
                 found.Invoke(New Action(Sub() Return))
@@ -62,6 +65,17 @@ Public Class App
         Dim done As IAsyncResult = Main.BeginInvoke(action)
         If Not done.AsyncWaitHandle.WaitOne(seconds * 1000) Then Throw New TimeoutException("still running; dialogs: " & String.Join(" | ", Seen))
         Main.EndInvoke(done)
+    End Sub
+
+    ''' <summary>Waits till a condition, checked on the program's thread, holds.</summary>
+    Public Sub WaitUntil(condition As Func(Of Boolean), Optional seconds As Integer = 30)
+        Dim deadline As Date = Now.AddSeconds(seconds)
+        Dim met As Boolean = False
+        Do Until met
+            If Now > deadline Then Throw New TimeoutException("condition not met")
+            Thread.Sleep(200)
+            Run(Sub() met = condition())
+        Loop
     End Sub
 
     ''' <summary>Starts an action on the program's thread without waiting, for one that opens a dialog.</summary>
@@ -85,11 +99,11 @@ Public Class App
     End Function
 
     Private Sub Answer(sender As Object, e As EventArgs)
-        If answering Then Return
+        If answering OrElse closed Then Return
         answering = True
         Try
-            For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
-                If Not f.Visible Then Continue For
+            For Each f As Form In Application.OpenForms.Cast(Of Form)().Except(stale).ToList()
+                If Not f.Visible OrElse f.InvokeRequired Then Continue For
                 Dim buttons = Controls(f).OfType(Of Button)().ToList()
                 Dim reply As String = Nothing
                 If f.GetType().Name = "MessageBoxForm" Then
@@ -129,6 +143,7 @@ Public Class App
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
+        closed = True
         If ui.IsAlive Then
             Main.BeginInvoke(Sub() Application.ExitThread())
             ui.Join(10000)

@@ -53,6 +53,31 @@ Public Class Receiver
         Directory.Delete(Path.GetDirectoryName(Root), True)
     End Sub
 
+    ''' <summary>
+    ''' Puts on partition 1 what an install leaves: the boot tools from the program's files folder
+    ''' with the given settings, the images and archives folders, and the given (path, text) files.
+    ''' </summary>
+    Public Sub Installed(settings As String(), ParamArray files() As String)
+        Dim tools As String = Path.Combine(Part(1), "softusb2")
+        Directory.CreateDirectory(tools)
+        Directory.CreateDirectory(Path.Combine(Part(1), "images"))
+        Directory.CreateDirectory(Path.Combine(Part(1), "archives"))
+        Tar("-xzf """ & Path.Combine(App.Folder, "files", "softusb2.tar.gz") & """ -C """ & tools & """")
+        File.WriteAllLines(Path.Combine(tools, "softusb2.conf"), settings)
+        Write(Part(1), files)
+    End Sub
+
+    Private Shared Sub Write(folder As String, files() As String)
+        For i = 0 To files.Length - 2 Step 2
+            Directory.CreateDirectory(Path.GetDirectoryName(Path.Combine(folder, files(i))))
+            File.WriteAllText(Path.Combine(folder, files(i)), files(i + 1))
+        Next
+    End Sub
+
+    Private Shared Sub Tar(arguments As String)
+        Process.Start(New ProcessStartInfo("tar", arguments) With {.UseShellExecute = False}).WaitForExit()
+    End Sub
+
     ''' <summary>A gzip'd tar named name, over 10 KB, holding the given (path, text) files.</summary>
     Public Shared Function Archive(name As String, ParamArray files() As String) As String
         ' The program takes the version from the first four digits after the last "\", which under
@@ -62,12 +87,9 @@ Public Class Receiver
         Dim filler(12 * 1024) As Byte
         Call New Random(1).NextBytes(filler)
         File.WriteAllBytes(Path.Combine(folder, "content", "filler.bin"), filler)
-        For i = 0 To files.Length - 2 Step 2
-            Directory.CreateDirectory(Path.GetDirectoryName(Path.Combine(folder, "content", files(i))))
-            File.WriteAllText(Path.Combine(folder, "content", files(i)), files(i + 1))
-        Next
+        Write(Path.Combine(folder, "content"), files)
         Dim archived As String = Path.Combine(folder, name)
-        Process.Start(New ProcessStartInfo("tar", "-czf """ & archived & """ -C """ & Path.Combine(folder, "content") & """ .") With {.UseShellExecute = False}).WaitForExit()
+        Tar("-czf """ & archived & """ -C """ & Path.Combine(folder, "content") & """ .")
         Return archived
     End Function
 
