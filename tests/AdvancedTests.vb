@@ -173,7 +173,7 @@ Public Class AdvancedTests
     End Sub
 
     <Fact>
-    Public Sub Backup_keeps_the_E2_settings_on_the_stick_and_the_PC_and_both_copies_restore_them()
+    Public Sub Backup_keeps_the_E2_settings_on_the_stick_and_the_PC_both_copies_restore_them_and_the_PC_copy_is_deleted()
         Using receiver As Receiver = Installed(False, "images/E2_mod_WELVIZO.image/etc/enigma2/settings", "old"), app As New App()
             Dim settings As String = Path.Combine(receiver.Part(1), "images", "E2_mod_WELVIZO.image", "etc", "enigma2", "settings")
             Dim adv As adv_form = Advanced(app)
@@ -197,6 +197,15 @@ Public Class AdvancedTests
                             End Sub)
                     Assert.Equal("old", File.ReadAllText(settings))
                 Next
+
+                app.Start(Sub() dialog.Button_przywracanie.PerformClick())
+                Dim copies As adv_filelist = app.WaitFor(Of adv_filelist)()
+                app.WaitUntil(Function() copies.ListBoxcleainingitems.Items.Count > 0)
+                app.Run(Sub()
+                            copies.ListBoxcleainingitems.SelectedItem = "<PC>\backup_" & stamp
+                            copies.Buttondelete.PerformClick()
+                        End Sub)
+                Assert.False(Directory.Exists(Path.Combine(App.Folder, "backup_" & stamp)))
             Finally
                 For Each folder In Directory.GetDirectories(App.Folder, "backup_*")
                     Directory.Delete(folder, True)
