@@ -36,7 +36,6 @@ Public Class adv_backup_restore
             write_log("Nieudany download kopii ustawień E2. Kończę pracę...", True, True)
             MsgBox("Nieudany download kopii ustawień E2. Kończę pracę...", MsgBoxStyle.Critical, SCmini.tytul_aplikacji)
         End If
-        SCmini.wyswietl_status("", True)
     End Sub
 
     Private Sub Button_przywracanie_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button_przywracanie.Click
