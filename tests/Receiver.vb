@@ -9,8 +9,6 @@ Public Class Receiver
     Implements IDisposable
 
     Public ReadOnly Root As String = Path.Combine(Path.GetTempPath(), "scmini-" & Guid.NewGuid().ToString("N"), "root")
-    ''' <summary>The command lines it received.</summary>
-    Public ReadOnly Log As New List(Of String)
     Private ReadOnly process As Process
 
     Public Sub New(running As Boolean, ParamArray table() As String)
@@ -24,15 +22,8 @@ Public Class Receiver
         process = Process.Start(New ProcessStartInfo("dotnet", """" & dll & """ --root """ & Root & """" & If(running, " --running", "")) With {.UseShellExecute = False, .RedirectStandardOutput = True})
         Dim ready As String = process.StandardOutput.ReadLine()
         If ready Is Nothing OrElse Not ready.StartsWith("ready") Then Throw New InvalidOperationException("stand-in receiver did not start: " & ready)
-        Dim reading As New Thread(Sub()
-                                      Dim line As String = process.StandardOutput.ReadLine()
-                                      Do While line IsNot Nothing
-                                          SyncLock Log
-                                              Log.Add(line.Substring(2))
-                                          End SyncLock
-                                          line = process.StandardOutput.ReadLine()
-                                      Loop
-                                  End Sub) With {.IsBackground = True}
+        ' It prints each command line it runs; those are read off so that it never waits to print.
+        Dim reading As New Thread(Sub() process.StandardOutput.ReadToEnd()) With {.IsBackground = True}
         reading.Start()
     End Sub
 
