@@ -85,6 +85,7 @@ Public Class FormMTC
         ' Gives the "exit" line a moment to go out before the form and its connection are
         ' disposed.
         Threading.Thread.Sleep(100)
+        Me.Close()
         Me.Dispose()
     End Sub
     Private Sub ListBoxcommands_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ListBoxcommands.SelectedIndexChanged

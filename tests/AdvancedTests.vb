@@ -122,7 +122,10 @@ Public Class AdvancedTests
             Assert.Contains("net 127.0.0.2 255.255.255.0 127.0.0.9 127.0.0.9", Settings(receiver))
 
             app.Run(Sub() mtc.Buttonexitmtc.PerformClick())
-            Assert.True(mtc.IsDisposed)
+            Dim adv As adv_form = app.WaitFor(Of adv_form)()
+            app.WaitUntil(Function() adv.Enabled)
+            app.Run(Sub() adv.Cancel_Button.PerformClick())
+            app.WaitUntil(Function() Not adv.Visible AndAlso app.Main.Enabled)
         End Using
     End Sub
 
