@@ -49,13 +49,14 @@ Namespace MinimalisticTelnet
             WriteLine("exit")
 
             System.Threading.Thread.Sleep(TimeOutMs)
+            tcpSocket.Close()
             tcpSocket = Nothing
         End Function
         Public Function Login(ByVal Username As String, _
             ByVal Password As String, ByVal LoginTimeOutMs As Integer) As String
 
-            ' The login exchange uses the caller's timeout, and the old value is put back after
-            ' the password step.
+            ' The login exchange uses the caller's timeout, and the old value is put back before
+            ' every return.
             Dim oldtimeout = TimeOutMs
             TimeOutMs = LoginTimeOutMs
 
@@ -65,9 +66,11 @@ Namespace MinimalisticTelnet
             ' counts as no answer.
             If s = Nothing Then
                 Me.errorreadingtelnet = True
+                TimeOutMs = oldtimeout
                 Return "Błąd łączenia poprzez telnet: brak odpowiedzi"
             ElseIf Not s.TrimEnd().EndsWith("#") Then
                 If Not s.TrimEnd().EndsWith(":") = True Then
+                    TimeOutMs = oldtimeout
                     Return "Błąd łączenia poprzez telnet: no login prompt"
                 Else
                     WriteLine(Username)
@@ -79,6 +82,7 @@ Namespace MinimalisticTelnet
 
             If Not s.TrimEnd().EndsWith("#") Then
                 If Not s.TrimEnd().EndsWith(":") = True Then
+                    TimeOutMs = oldtimeout
                     Return s & vbCrLf & "Błąd łączenia poprzez telnet: no password prompt"
                 Else
                     WriteLine(Password)
@@ -165,7 +169,7 @@ Namespace MinimalisticTelnet
                         If inputverb = -1 Then Exit Select
                         Select Case inputverb
                             Case &HFF
-                                sb.Append(inputverb)
+                                sb.Append(Chr(inputverb))
                             Case &HFD, &HFE, &HFB, &HFC
 
                                 Dim inputoption As Integer = tcpSocket.GetStream().ReadByte()
