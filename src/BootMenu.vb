@@ -49,14 +49,14 @@ Public Class BootMenu
         Dim tel As New MinimalisticTelnet.TelnetConnection(ip, 23)
         write_log(LANG.translate("Status podłączenia: ", False) & tel.Login("root", "kathrein", 350), True, True)
 
-        If InStr(komenda_telnet("ls /tmp/configurator/softusb2", tel, 0, ""), "softusb2.sh") > 1 Then
+        If InStr(komenda_telnet("ls /tmp/configurator/softusb2", tel, 0, ""), "softusb2.sh") > 0 Then
             pokaz_status("Partycja jest już zamontowana...")
         Else
             pokaz_status("Szukanie partycji UFS910...")
             If upload_file_2_kathrein("ftp://" & ip & "/%2ftmp/findfs", SCmini.appPath & "\files\findfs", "root", "kathrein") = False Then
                 pokaz_status("Nieudany uplad pliku findfs. Kończę pracę...")
                 MsgBox(LANG.translate("Nieudany uplad pliku findfs. Kończę pracę...", False), MsgBoxStyle.Critical, SCmini.tytul_aplikacji)
-                tel.WriteLine("exit")
+                tel.logout()
                 Exit Sub
             End If
             komenda_telnet("chmod 755 /tmp/findfs", tel, 0, "")
@@ -65,7 +65,7 @@ Public Class BootMenu
             If InStr(sciezka, "/dev/sd") < 1 Then
                 pokaz_status("Partycja UFS910 nie znaleziona. Kończę pracę...")
                 MsgBox(LANG.translate("Partycja z SoftUSB2 nie znaleziona. Kończę pracę...", False), MsgBoxStyle.Critical, SCmini.tytul_aplikacji)
-                tel.WriteLine("exit")
+                tel.logout()
                 Exit Sub
             End If
             ' The device runs from "/dev/sd" to the line end, e.g. "/dev/sda1".
@@ -75,7 +75,7 @@ Public Class BootMenu
             komenda_telnet("mkdir /tmp/configurator", tel, 0, "")
             komenda_telnet("mount " & sciezka & " /tmp/configurator -t " & If(fat, "vfat", "ext3"), tel, 0, "")
         End If
-        tel.WriteLine("exit")
+        tel.logout()
     End Sub
 
     Private Sub pokaz_status(ByVal tekst As String)

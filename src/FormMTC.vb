@@ -41,6 +41,7 @@ Public Class FormMTC
             Do While reader.Peek <> -1
                 ListBoxcommands.Items.Add(reader.ReadLine())
             Loop
+            reader.Close()
         End If
     End Sub
 
@@ -81,9 +82,9 @@ Public Class FormMTC
         End If
     End Sub
     Private Sub Buttonexitmtc_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Buttonexitmtc.Click
-        telnetclient.WriteLine("exit")
-        ' Gives the "exit" line a moment to go out before the form and its connection are
-        ' disposed.
+        telnetclient.logout()
+        ' logout sends "exit" and closes the connection; a moment more passes before the form
+        ' is disposed.
         Threading.Thread.Sleep(100)
         Me.Close()
         Me.Dispose()
@@ -121,7 +122,7 @@ Public Class FormMTC
             TextBoxmtcresponse.Text &= resp
             ' Finding the script means the partition is already mounted, so the upload and mount
             ' steps are skipped.
-            If InStr(resp, "softusb2.sh") > 1 Then
+            If InStr(resp, "softusb2.sh") > 0 Then
                 TextBoxmtcresponse.Text &= vbNewLine & "Partycja jest już zamontowana..." & vbNewLine
             Else
                 TextBoxmtcresponse.Text &= vbNewLine & "Szukanie partycji UFS910..."

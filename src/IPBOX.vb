@@ -207,6 +207,7 @@ Module IPBOX
         Else
             write_log(LANG.translate("Nie znaleziono urządzenia /dev/", False) & pendrive & LANG.translate(", kończę pracę...", False), True, True)
             MsgBox(LANG.translate("Nie znaleziono urządzenia /dev/", False) & pendrive & LANG.translate(". Prawdopodobnie nie postąpiłeś zgodnie z instrukcjami. Kończę pracę...", False), MsgBoxStyle.Critical, SCmini.tytul_aplikacji)
+            telnetclient.logout()
             Exit Function
         End If
         ' From here pendrive holds the full device path, and partition 1 is pendrive & "1",
@@ -218,10 +219,11 @@ Module IPBOX
             SCmini.wyswietl_status(LANG.translate("Odmontowywanie " & pendrive & "1...", False), True)
             write_log(LANG.translate("Odmontowywanie " & pendrive & "1...", False), True, True)
             Dim mnt As String = ""
-            ' Each mount line reads "device on mountpoint type fs". The mount point is the
-            ' text between " on " and " type". The search then moves past "type" to reach the
-            ' next entry for partition 1.
+            ' Each mount line reads "device on mountpoint type fs". A pass starts at the next
+            ' line of partition 1; the mount point is the text between " on " and " type". The
+            ' search then moves past "type" to reach the next entry for partition 1.
             Do While InStr(s, pendrive & "1")
+                s = Mid(s, InStr(s, pendrive & "1"))
                 mnt = Mid(s, 1, InStr(s, "type") - 2)
                 mnt = Mid(mnt, InStr(s, "on") + 3)
                 komenda_telnet(" umount -f " & mnt, telnetclient, 0, "")
@@ -234,6 +236,7 @@ Module IPBOX
         If InStr(s, pendrive) Then
             write_log(LANG.translate("Urządzenie " & pendrive & " zamontowane i zablokowane, kończę pracę...", False), True, True)
             MsgBox(LANG.translate("Urządzenie " & pendrive & " jest zamontowane. Prawdopodobnie nie postąpiłeś zgodnie z instrukcjami. Kończę pracę...", False), MsgBoxStyle.Critical, SCmini.tytul_aplikacji)
+            telnetclient.logout()
             Exit Function
         End If
         ' full stays False unless an existing SOFTUSB2 partition is found and the user chooses
@@ -248,6 +251,7 @@ Module IPBOX
         If Not send_ok Then
             write_log("Nieudany uplad pliku findfs. Kończę pracę...", True, True)
             translated_msgbox("Nieudany uplad pliku findfs. Kończę pracę...", MsgBoxStyle.Critical, SCmini.tytul_aplikacji)
+            telnetclient.logout()
             Exit Function
         End If
         komenda_telnet("chmod 755 /tmp/findfs", telnetclient, 0, "")
@@ -270,12 +274,16 @@ Module IPBOX
         End If
         If full = False Then
             Dim busybox_send_ok As Boolean
-            translated_msgbox("Naciśnij OK aby sformatować dysk i zainstalować E2.", MsgBoxStyle.OkCancel, SCmini.tytul_aplikacji)
+            If translated_msgbox("Naciśnij OK aby sformatować dysk i zainstalować E2.", MsgBoxStyle.OkCancel, SCmini.tytul_aplikacji) = MsgBoxResult.Cancel Then
+                telnetclient.logout()
+                Exit Function
+            End If
             SCmini.wyswietl_status(LANG.translate("Tworzenie partycji...", False), True)
             busybox_send_ok = upload_file_2_kathrein("ftp://" & SCmini.adres_ip & "/%2ftmp/busybox", SCmini.appPath & "\files\busybox", "root", password)
             If Not busybox_send_ok Then
                 write_log(LANG.translate("Nieudany uplad pliku busybox. Kończę pracę...", False), True, True)
                 MsgBox(LANG.translate("Nieudany uplad pliku busybox. Kończę pracę...", False), MsgBoxStyle.Critical, SCmini.tytul_aplikacji)
+                telnetclient.logout()
                 Exit Function
             End If
             write_log(LANG.translate("Podłączanie do serwisu telnet pod adresem: ", False) & SCmini.adres_ip, True, True)
@@ -283,6 +291,7 @@ Module IPBOX
             If Not utworz_partycje_IPBOX(telnetclient) Then
                 write_log(LANG.translate("Błąd tworzenia partycji, kończę pracę!!!", False), True, True)
                 MsgBox(LANG.translate("Błąd tworzenia partycji, kończę pracę!!!", False), MsgBoxStyle.Exclamation, SCmini.tytul_aplikacji)
+                telnetclient.logout()
                 Exit Function
             End If
             write_log(LANG.translate("Partycja założona poprawnie, formatowanie...", False), True, True)
@@ -304,6 +313,8 @@ Module IPBOX
             write_log(LANG.translate("Nieudany uplad pliku softusb2.tar.gz. Kończę pracę...", False), True, True)
             MsgBox(LANG.translate("Nieudany uplad pliku softusb2.tar.gz. Kończę pracę...", False), MsgBoxStyle.Critical, SCmini.tytul_aplikacji)
             SCmini.Close()
+            telnetclient.logout()
+            Exit Function
         End If
         SCmini.wyswietl_status(LANG.translate("Montowanie partycji...", False), True)
         komenda_telnet("mkdir /tmp/configurator", telnetclient, 0, "")
@@ -339,6 +350,7 @@ Module IPBOX
         ' Installation stops rather than unpacking the new image over leftover files.
         If Len(s) > 0 Then
             translated_msgbox("Katalog E2_mod_WELVIZO.image nie został poprawnie wyczyszczony. Spróbuj go skasować ręcznie poprzez FTP i ponów próbę instalacji", MsgBoxStyle.Critical, SCmini.tytul_aplikacji)
+            telnetclient.logout()
             Exit Function
         End If
         SCmini.wyswietl_status("Nagrywanie E2 mod WELVIZO", True)
@@ -351,6 +363,7 @@ Module IPBOX
             If Not send_ok Then
                 write_log(LANG.translate("Nieudany uplad pliku E2_mod_WELVIZO.part. Kończę pracę...", False), True, True)
                 MsgBox(LANG.translate("Nieudany uplad pliku E2_mod_WELVIZO.part. Kończę pracę...", False), MsgBoxStyle.Critical, SCmini.tytul_aplikacji)
+                telnetclient.logout()
                 Exit Function
             End If
         End If
@@ -380,14 +393,14 @@ Module IPBOX
         s = komenda_telnet("./softusb2.sh set image 1 'Flash-" & typ_boxa & "' dgs flash", telnetclient, 0, "")
         ' With no version known, image 2 gets a generic title.
         If SCmini.wersja_softu = "" Then
-            s = komenda_telnet("./softusb2.sh set image 2 'WELVIZO Enigma2' e2 partdir '/images/E2_mod_WELVIZO.image' 0:1", telnetclient, 0, "")
+            s = komenda_telnet("./softusb2.sh set image 2 'WELVIZO Enigma2' e2 partdir '/images/E2_mod_WELVIZO.image' SOFTUSB2 0:1", telnetclient, 0, "")
         Else
             s = komenda_telnet("./softusb2.sh set image 2 'WELVIZO E2-" & SCmini.wersja_softu & "' e2 partdir '/images/E2_mod_WELVIZO.image' SOFTUSB2 0:1", telnetclient, 0, "")
         End If
         s = komenda_telnet("./softusb2.sh status", telnetclient, 0, "")
         s = komenda_telnet("./softusb2.sh set lastboot 2", telnetclient, 0, "")
         komenda_telnet("sync", telnetclient, 0, "")
-        telnetclient.WriteLine("exit")
+        telnetclient.logout()
         info = LANG.translate("Instalacja Enigma2 mod WELVIZO na SoftUSB2 zakończona.", False) & vbCrLf
         info = info & vbCrLf & LANG.translate("W przypadku problemów z uruchomieniem tunera wyjmij pendrive. Tuner powinien uruchomić się normalnie.", False)
         info = info & vbCrLf & LANG.translate("Gdy BootMENU się nie aktywuje prawdopodobnie nie używasz standardowego U-boota.", False)
@@ -470,7 +483,7 @@ Module IPBOX
         write_log(odpowiedz, True, True)
         ' Finding partition 1 here sets True even if "Syncing disks" was missing. When it
         ' isn't found, the value from the check above stands.
-        If InStr(odpowiedz, pendrive & "1") Then
+        If InStr(odpowiedz, Mid(pendrive, 6) & "1") Then
             write_log("Partycja znaleziona", True, True)
             utworz_partycje_IPBOX = True
         End If

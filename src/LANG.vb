@@ -49,7 +49,7 @@ Public Module LANG
         If SCmini.language <> "PL" Then
             If InStr(translations_file, "msgid " & Chr(34) & tekst) Then
 
-                Dim pos As Integer = InStr(translations_file, tekst)
+                Dim pos As Integer = InStr(translations_file, "msgid " & Chr(34) & tekst)
                 Dim lang As String = Mid(translations_file, pos)
                 If InStr(lang, "msg" & SCmini.language) Then
                     ' Skips 7 characters: "msg", the two-letter code, a space and the opening

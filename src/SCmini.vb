@@ -101,7 +101,7 @@ Public Class SCmini
         ' IsNumeric accepts. Example: "C:\img\E2_2134_mod.tar.gz" gives "E2_2134_mod.tar.gz", then
         ' "2134". With no such run the user is asked for the version.
         wersja_softu = Mid(nazwa_image, InStrRev(nazwa_image, "\") + 1)
-        For j = 1 To Len(wersja_softu) - 4
+        For j = 1 To Len(wersja_softu) - 3
             If IsNumeric(Mid(wersja_softu, j, 4)) Then
                 wersja_softu = Mid(wersja_softu, j, 4)
                 Exit For
@@ -227,6 +227,7 @@ dalej:
         Else
             write_log(LANG.translate("Nie znaleziono urządzenia /dev/sda, kończę pracę...", False), True, True)
             MsgBox(LANG.translate("Nie znaleziono urządzenia /dev/sda. Prawdopodobnie nie postąpiłeś zgodnie z instrukcjami. Kończę pracę...", False), MsgBoxStyle.Critical, tytul_aplikacji)
+            telnet_kathrein.logout()
             Exit Sub
         End If
 
@@ -237,9 +238,10 @@ dalej:
             wyswietl_status(LANG.translate("Odmontowywanie /dev/sda1...", False))
             write_log(LANG.translate("Odmontowywanie /dev/sda1...", False), True, True)
             Dim partycja As String = ""
-            ' Each pass unmounts one mount of /dev/sda1 and cuts the text after its "type" word.
-            ' The loop ends when no "/dev/sda1" is left in the remaining text.
+            ' Each pass starts at the next /dev/sda1 line, unmounts its mount point and cuts the text
+            ' after its "type" word. The loop ends when no "/dev/sda1" is left in the remaining text.
             Do While InStr(construct, "/dev/sda1")
+                construct = Mid(construct, InStr(construct, "/dev/sda1"))
                 partycja = Mid(construct, 1, InStr(construct, "type") - 2)
                 partycja = Mid(partycja, InStr(construct, "on") + 3)
                 komenda_telnet(" umount -f " & partycja, telnet_kathrein, 0, "")
@@ -254,6 +256,7 @@ dalej:
             'cos jest nadal zamontowane a do tego moglo albo jest zabezpieczone haslem
             write_log(LANG.translate("Urządzenie /dev/sda zamontowane i zablokowane, kończę pracę...", False), True, True)
             MsgBox(LANG.translate("Urządzenie /dev/sda jest zamontowane. Prawdopodobnie nie postąpiłeś zgodnie z instrukcjami. Kończę pracę...", False), MsgBoxStyle.Critical, tytul_aplikacji)
+            telnet_kathrein.logout()
             Exit Sub
         End If
 
@@ -266,6 +269,7 @@ dalej:
         If is_uploaded = False Then
             write_log("Nieudany uplad pliku findfs. Kończę pracę...", True, True)
             translated_msgbox("Nieudany uplad pliku findfs. Kończę pracę...", MsgBoxStyle.Critical, tytul_aplikacji)
+            telnet_kathrein.logout()
 
 
         Else
@@ -289,6 +293,7 @@ dalej:
             If partycja_jest = False Then
                 ustawienia_odp = translated_msgbox("Naciśnij OK aby sformatować dysk i zainstalować E2.", MsgBoxStyle.OkCancel, tytul_aplikacji)
                 If ustawienia_odp = MsgBoxResult.Cancel Then
+                    telnet_kathrein.logout()
                     Exit Sub
                 End If
                 wyswietl_status(LANG.translate("Tworzenie partycji...", False))
@@ -297,6 +302,7 @@ dalej:
                 If is_uploaded = False Then
                     write_log(LANG.translate("Nieudany uplad pliku busybox. Kończę pracę...", False), True, True)
                     MsgBox(LANG.translate("Nieudany uplad pliku busybox. Kończę pracę...", False), MsgBoxStyle.Critical, tytul_aplikacji)
+                    telnet_kathrein.logout()
                     Exit Sub
 
                 End If
@@ -307,6 +313,7 @@ dalej:
                 If Not utworz_partycje(telnet_kathrein) Then
                     write_log(LANG.translate("Błąd tworzenia partycji, kończę pracę!!!", False), True, True)
                     MsgBox(LANG.translate("Błąd tworzenia partycji, kończę pracę!!!", False), MsgBoxStyle.Exclamation, tytul_aplikacji)
+                    telnet_kathrein.logout()
                     Exit Sub
 
                 End If
@@ -327,6 +334,7 @@ dalej:
             If is_uploaded = False Then
                 write_log(LANG.translate("Nieudany uplad pliku mkdosfs. Kończę pracę...", False), True, True)
                 MsgBox(LANG.translate("Nieudany uplad pliku mkdosfs. Kończę pracę...", False), MsgBoxStyle.Critical, tytul_aplikacji)
+                telnet_kathrein.logout()
                 Exit Sub
 
             Else
@@ -346,6 +354,7 @@ dalej:
                 If is_uploaded = False Then
                     write_log(LANG.translate("Nieudany uplad pliku findfs. Kończę pracę...", False), True, True)
                     MsgBox(LANG.translate("Nieudany uplad pliku findfs. Kończę pracę...", False), MsgBoxStyle.Critical, tytul_aplikacji)
+                    telnet_kathrein.logout()
                     Exit Sub
 
                 End If
@@ -372,6 +381,7 @@ dalej:
             If is_uploaded = False Then
                 write_log(LANG.translate("Nieudany uplad pliku softusb2.tar.gz. Kończę pracę...", False), True, True)
                 MsgBox(LANG.translate("Nieudany uplad pliku softusb2.tar.gz. Kończę pracę...", False), MsgBoxStyle.Critical, tytul_aplikacji)
+                telnet_kathrein.logout()
                 Exit Sub
 
 
@@ -423,6 +433,7 @@ dalej:
                 construct = Replace(construct, vbCr, "")
                 If Len(construct) > 0 Then
                     translated_msgbox("Katalog E2_mod_WELVIZO.image nie został poprawnie wyczyszczony. Spróbuj go skasować ręcznie poprzez FTP i ponów próbę instalacji", MsgBoxStyle.Critical, tytul_aplikacji)
+                    telnet_kathrein.logout()
                     Exit Sub
                 End If
             End If
@@ -433,6 +444,7 @@ dalej:
             If is_uploaded = False Then
                 write_log(LANG.translate("Nieudany uplad pliku E2_mod_WELVIZO.part. Kończę pracę...", False), True, True)
                 MsgBox(LANG.translate("Nieudany uplad pliku E2_mod_WELVIZO.part. Kończę pracę...", False), MsgBoxStyle.Critical, tytul_aplikacji)
+                telnet_kathrein.logout()
                 Exit Sub
 
             End If
@@ -466,10 +478,12 @@ dalej:
                 construct = komenda_telnet("ls /tmp/configurator/images/E2_mod_WELVIZO.*", telnet_kathrein, 0, "")
                 If InStr(construct, "part") < 1 Then
                     MsgBox("Tworzenie image softusb2 nieudane, brak pliku E2_mod_WELVIZO.part. Kończę..", MsgBoxStyle.Exclamation)
+                    telnet_kathrein.logout()
                     Exit Sub
                 End If
                 If InStr(construct, "uImage") < 1 Then
                     MsgBox("Tworzenie image softusb2 nieudane, brak pliku E2_mod_WELVIZO.uImage. Kończę..", MsgBoxStyle.Exclamation)
+                    telnet_kathrein.logout()
                     Exit Sub
                 End If
 
@@ -477,6 +491,7 @@ dalej:
                 construct = komenda_telnet("ls /tmp/configurator/softusb2/swap.*", telnet_kathrein, 0, "")
                 If InStr(construct, "swap.part") < 1 Then
                     MsgBox("Tworzenie pliku swap nieudane, brak pliku swap.part. Kończę..", MsgBoxStyle.Exclamation)
+                    telnet_kathrein.logout()
                     Exit Sub
                 End If
             Else
@@ -568,7 +583,7 @@ dalej:
             komenda_telnet("sync", telnet_kathrein, 0, "")
 
             ' Ends the telnet shell session; no further commands are sent on this connection.
-            telnet_kathrein.WriteLine("exit")
+            telnet_kathrein.logout()
 
             pytanie = LANG.translate("Instalacja Enigma2 mod WELVIZO na SoftUSB2 zakończona. Uruchom tuner, aby aktywować BootMENU", False) & vbCrLf
             pytanie &= vbNewLine & LANG.translate("W przypadku problemów z uruchomieniem tunera wyjmij pendrive. Tuner powinien uruchomić się normalnie.", False)
@@ -688,8 +703,8 @@ dalej:
             Dim fileWriter As System.IO.StreamWriter
             fileWriter = New System.IO.StreamWriter(appPath & "\scmini.ini")
             Try
-                fileWriter.WriteLine(wersja_softu)
                 fileWriter.WriteLine(language)
+                fileWriter.WriteLine(wersja_softu)
                 fileWriter.Close()
             Catch x As Exception
             End Try
@@ -753,7 +768,7 @@ dalej:
         ' file name.
         Dim j As Integer
         wersja_softu = Mid(nazwa_image, InStrRev(nazwa_image, "\") + 1)
-        For j = 1 To Len(wersja_softu) - 4
+        For j = 1 To Len(wersja_softu) - 3
             If IsNumeric(Mid(wersja_softu, j, 4)) Then
                 wersja_softu = Mid(wersja_softu, j, 4)
                 Exit For
@@ -832,6 +847,7 @@ dalej:
         If is_uploaded = False Then
             write_log(LANG.translate("Nieudany uplad pliku findfs. Kończę pracę...", False), True, True)
             MsgBox(LANG.translate("Nieudany uplad pliku findfs. Kończę pracę...", False), MsgBoxStyle.Critical, tytul_aplikacji)
+            telnet_kathrein.logout()
         Else
             komenda_telnet("chmod 755 /tmp/findfs", telnet_kathrein, 0, "")
 
@@ -849,6 +865,7 @@ dalej:
             Else
                 write_log(LANG.translate("Partycja UFS910 nie znaleziona. Kończę pracę...", False), True, True)
                 MsgBox(LANG.translate("Partycja z SoftUSB2 nie znaleziona. Kończę pracę...", False), MsgBoxStyle.Critical, tytul_aplikacji)
+                telnet_kathrein.logout()
                 Exit Sub
             End If
             komenda_telnet("rm -f /tmp/findfs", telnet_kathrein, 0, "")
@@ -858,9 +875,9 @@ dalej:
             komenda_telnet("mkdir /tmp/configurator", telnet_kathrein, 0, "")
             ' czyFAT is always True at this point, since the EXT3 case returned above.
             If czyFAT = True Then
-                komenda_telnet("mount /dev/sda1 /tmp/configurator -t vfat", telnet_kathrein, 0, "")
+                komenda_telnet("mount " & partycja & " /tmp/configurator -t vfat", telnet_kathrein, 0, "")
             Else
-                komenda_telnet("mount /dev/sda1 /tmp/configurator -t ext3", telnet_kathrein, 0, "")
+                komenda_telnet("mount " & partycja & " /tmp/configurator -t ext3", telnet_kathrein, 0, "")
             End If
 
             construct = komenda_telnet("ls /tmp/configurator", telnet_kathrein, 0, "")
@@ -869,6 +886,7 @@ dalej:
             ' anything is deleted.
             If InStr(construct, "images") < 1 Then
                 translated_msgbox("Błąd montowania urządzenia. Kończę pracę...", MsgBoxStyle.Exclamation, tytul_aplikacji)
+                telnet_kathrein.logout()
                 Exit Sub
             End If
 
@@ -886,6 +904,7 @@ dalej:
             If is_uploaded = False Then
                 write_log(LANG.translate("Nieudany uplad pliku E2_mod_WELVIZO.part. Kończę pracę...", False), True, True)
                 MsgBox(LANG.translate("Nieudany uplad pliku E2_mod_WELVIZO.part. Kończę pracę...", False), MsgBoxStyle.Critical, tytul_aplikacji)
+                telnet_kathrein.logout()
                 Exit Sub
             End If
 
@@ -909,10 +928,12 @@ dalej:
             construct = komenda_telnet("ls /tmp/configurator/images/E2_mod_WELVIZO.*", telnet_kathrein, 0, "")
             If InStr(construct, "part") < 1 Then
                 MsgBox("Tworzenie image softusb2 nieudane, brak pliku E2_mod_WELVIZO.part. Kończę..", MsgBoxStyle.Exclamation)
+                telnet_kathrein.logout()
                 Exit Sub
             End If
             If InStr(construct, "uImage") < 1 Then
                 MsgBox("Tworzenie image softusb2 nieudane, brak pliku E2_mod_WELVIZO.uImage. Kończę..", MsgBoxStyle.Exclamation)
+                telnet_kathrein.logout()
                 Exit Sub
             End If
             'sprawdzamy czy jest plik swap jezeli nie to robimy go komenda: ./softusb2.sh mkswap 80 (80 MBytes)
@@ -928,6 +949,7 @@ dalej:
                 construct = komenda_telnet("ls /tmp/configurator/softusb2/swap.*", telnet_kathrein, 0, "")
                 If InStr(construct, "swap.part") < 1 Then
                     MsgBox("Tworzenie pliku swap nieudane, brak pliku swap.part. Kończę..", MsgBoxStyle.Exclamation)
+                    telnet_kathrein.logout()
                     Exit Sub
                 End If
             End If
@@ -940,7 +962,7 @@ dalej:
             construct = komenda_telnet("./softusb2.sh set lastboot 2", telnet_kathrein, 0, "")
             komenda_telnet("sync", telnet_kathrein, 0, "")
 
-            telnet_kathrein.WriteLine("exit")
+            telnet_kathrein.logout()
 
             pytanie = LANG.translate("Update Enigma2 mod WELVIZO na SoftUSB2 zakończony. Możesz przeładować tuner", False)
             If wersja_softu <> "" Then pytanie = Replace(pytanie, "Enigma2", "Enigma2 v." & wersja_softu)

@@ -72,7 +72,7 @@ Public Class adv_filelist
             ' argument. Removing the tag from "<UFS910>/archives/a.tgz" gives
             ' "/tmp/configurator//archives/a.tgz".
             readinfo = komenda_telnet("rm -fr '/tmp/configurator/" & Replace(Replace(ListBoxcleainingitems.SelectedItem, "<UFS910>", ""), "'", "'\''") & "'", objTelnet, 0, "")
-            objTelnet.WriteLine("exit")
+            objTelnet.logout()
 
 
         End If
@@ -186,7 +186,7 @@ Public Class adv_filelist
         BootMenu.status.Text = "Koniec"
         Me.Refresh()
 
-        objTelnet.WriteLine("exit")
+        objTelnet.logout()
         '''''''''''''''''''''''''''''''''''''''''''''''''''''''
     End Sub
 

@@ -153,7 +153,7 @@ Public Class adv_form
                 ' InStr is 1-based and returns 0 when there is no match. A listing containing
                 ' softusb2.sh means the partition is already mounted on /tmp/configurator, and the
                 ' find-and-mount steps are skipped.
-                If InStr(b, "softusb2.sh") > 1 Then
+                If InStr(b, "softusb2.sh") > 0 Then
                     SCmini.wyswietl_status("Partycja jest już zamontowana...", True)
                     mount_jest = False
                 End If
@@ -169,6 +169,7 @@ Public Class adv_form
                     If sukces = False Then
                         write_log(LANG.translate("Nieudany uplad pliku findfs. Kończę pracę...", False), True, True)
                         MsgBox(LANG.translate("Nieudany uplad pliku findfs. Kończę pracę...", False), MsgBoxStyle.Critical, SCmini.tytul_aplikacji)
+                        tel.logout()
                         Exit Sub
                     End If
 
@@ -191,7 +192,7 @@ Public Class adv_form
                     Else
                         write_log(LANG.translate("Partycja UFS910 nie znaleziona. Kończę pracę...", False), True, True)
                         MsgBox(LANG.translate("Partycja z SoftUSB2 nie znaleziona. Kończę pracę...", False), MsgBoxStyle.Critical, SCmini.tytul_aplikacji)
-                        tel.WriteLine("exit")
+                        tel.logout()
                         Exit Sub
                     End If
 
@@ -216,7 +217,7 @@ Public Class adv_form
                 ' directory is also where the new image is written below.
                 If InStr(b, "images") < 1 Then
                     translated_msgbox("Błąd montowania urządzenia. Kończę pracę...", MsgBoxStyle.Exclamation, SCmini.tytul_aplikacji)
-                    tel.WriteLine("exit")
+                    tel.logout()
                     Exit Sub
                 End If
 
@@ -224,6 +225,7 @@ Public Class adv_form
                 'wywolanie rozpakowania obrazu
                 Dim sciezka_plik As String = functions.image_2_upload()
                 If LCase(sciezka_plik) = "false" Then
+                    tel.logout()
                     Exit Sub
                 End If
 
@@ -232,6 +234,7 @@ Public Class adv_form
                 If s = False Then
                     write_log(LANG.translate("Nieudany uplad pliku tar.gz. Kończę pracę...", False), True, True)
                     MsgBox(LANG.translate("Nieudany uplad pliku tar.gz. Kończę pracę...", False), MsgBoxStyle.Critical, SCmini.tytul_aplikacji)
+                    tel.logout()
                     Exit Sub
                 End If
 
@@ -263,10 +266,10 @@ Public Class adv_form
                 b = functions.komenda_telnet("./softusb2.sh mkimage ../archives/tmp.tar.gz '../images/" & Replace(nazwa_image, "'", "'\''") & "' " & wielkosc_image, tel, 180, "Tworzę image")
 
                 'kasowanie uploadu archiwum bootdir
-                b = functions.komenda_telnet("rm if /tmp/configurator/archives/tmp.tar.gz", tel, 0, "")
+                b = functions.komenda_telnet("rm -f /tmp/configurator/archives/tmp.tar.gz", tel, 0, "")
 
                 'wylogowanie
-                tel.WriteLine("exit")
+                tel.logout()
 
                 SCmini.wyswietl_status("Image softusb2 utworzone.", True)
 
@@ -340,7 +343,7 @@ Public Class adv_form
 
             b = functions.komenda_telnet("ls /tmp/configurator/softusb2", tel, 0, "")
 
-            If InStr(b, "softusb2.sh") > 1 Then
+            If InStr(b, "softusb2.sh") > 0 Then
                 SCmini.wyswietl_status("Partycja jest już zamontowana...", True)
                 mount_jest = False
             End If
@@ -356,6 +359,7 @@ Public Class adv_form
                 If sukces = False Then
                     write_log(LANG.translate("Nieudany uplad pliku findfs. Kończę pracę...", False), True, True)
                     MsgBox(LANG.translate("Nieudany uplad pliku findfs. Kończę pracę...", False), MsgBoxStyle.Critical, SCmini.tytul_aplikacji)
+                    tel.logout()
                     Exit Sub
                 End If
 
@@ -375,7 +379,7 @@ Public Class adv_form
                 Else
                     write_log(LANG.translate("Partycja UFS910 nie znaleziona. Kończę pracę...", False), True, True)
                     MsgBox(LANG.translate("Partycja z SoftUSB2 nie znaleziona. Kończę pracę...", False), MsgBoxStyle.Critical, SCmini.tytul_aplikacji)
-                    tel.WriteLine("exit")
+                    tel.logout()
                     Exit Sub
                 End If
 
@@ -391,12 +395,13 @@ Public Class adv_form
             b = functions.komenda_telnet("ls /tmp/configurator", tel, 0, "")
             If InStr(b, "images") < 1 Then
                 translated_msgbox("Błąd montowania urządzenia. Kończę pracę...", MsgBoxStyle.Exclamation, SCmini.tytul_aplikacji)
-                tel.WriteLine("exit")
+                tel.logout()
                 Exit Sub
             End If
 
             SCmini.wyswietl_status("Backup partycji...", True)
-            b = functions.komenda_telnet("tar -czf /tmp/partition_backup.tar.gz -C /tmp/configurator", tel, 0, "")
+            b = functions.komenda_telnet("tar -czf /tmp/partition_backup.tar.gz -C /tmp/configurator .", tel, 0, "")
+            tel.logout()
             MsgBox("teraz download do komputera")
 
         Else

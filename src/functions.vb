@@ -32,7 +32,7 @@ Public Module functions
         Dim strlen As Integer = str.Length
 
         ' Grows the ini file bytes so the type text can be appended after them.
-        ReDim Preserve str(strlen + Len(typ))
+        ReDim Preserve str(strlen + Len(typ) - 1)
 
         For y As Integer = 0 To Len(typ) - 1
             ' Each character goes in as a single byte.
@@ -72,10 +72,9 @@ Public Module functions
             write_log(translate("Upload pliku ") + pathfile + translate(" do ") + link)
             SCmini.wyswietl_status(translate("Upload pliku ") + fileName)
             Stream_up = Kathrein_ftp.GetRequestStream()
-            ' Chunk size is one hundredth of the file. For 1,000,050 bytes that gives 10,000 bytes
-            ' per chunk: 100 passes write 1,000,000 bytes and the clamp below trims the last pass
-            ' to 50.
-            toUploadByte = CType(FILE_contents.Length / 100, Integer)
+            ' Chunk size is one hundredth of the file, rounded up. For 1,000,050 bytes that gives
+            ' 10,001 bytes per chunk: the clamp below trims the 100th pass to 9,951 and the last to 0.
+            toUploadByte = CType(Math.Ceiling(FILE_contents.Length / 100), Integer)
             Dim total_up As Integer = 0
             ' Runs 101 times, for 0 to 100 percent, so the clamp at the next line is what keeps
             ' the final writes within the array.
@@ -95,6 +94,8 @@ Public Module functions
 
         Catch
             Success = False
+            ' Ends the unfinished upload and its FTP connection.
+            If Kathrein_ftp IsNot Nothing Then Kathrein_ftp.Abort()
         End Try
         Return Success
     End Function
@@ -398,7 +399,7 @@ end_telnet:
         For Each komenda As String In komendy
             odpowiedz = komenda_telnet(komenda, tel, 0, "")
         Next
-        tel.WriteLine("exit")
+        tel.logout()
         Return Mid(odpowiedz, 1, InStrRev(odpowiedz, vbLf))
     End Function
 End Module

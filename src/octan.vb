@@ -182,6 +182,7 @@ Otaguj_IP:
         Else
             write_log(LANG.translate("Nie znaleziono urządzenia /dev/", False) & pendrive & LANG.translate(", kończę pracę...", False), True, True)
             MsgBox(LANG.translate("Nie znaleziono urządzenia /dev/", False) & pendrive & LANG.translate(". Prawdopodobnie nie postąpiłeś zgodnie z instrukcjami. Kończę pracę...", False), MsgBoxStyle.Critical, SCmini.tytul_aplikacji)
+            octantClient.logout()
             Exit Function
         End If
         ' From here on pendrive is a full path, e.g. "/dev/sdb". Partitions are then built by
@@ -196,10 +197,12 @@ Otaguj_IP:
             SCmini.wyswietl_status(LANG.translate("Odmontowywanie " & pendrive & "X...", False), True)
             write_log(LANG.translate("Odmontowywanie " & pendrive & "X...", False), True, True)
             Dim jaki As String = ""
-            ' Each mount line reads "<device> on <mountpoint> type ...". A pass cuts the text
-            ' before "type" and keeps what follows "on " as the mount point. It then
-            ' force-unmounts that point and drops the text up to "type" to reach the next line.
+            ' Each mount line reads "<device> on <mountpoint> type ...". A pass starts at the
+            ' stick's next line, cuts the text before "type" and keeps what follows "on " as the
+            ' mount point. It then force-unmounts that point and drops the text up to "type" to
+            ' reach the next line.
             Do While InStr(wynik, pendrive)
+                wynik = Mid(wynik, InStr(wynik, pendrive))
                 jaki = Mid(wynik, 1, (InStr(wynik, "type") - 2))
                 jaki = Mid(jaki, (InStr(wynik, "on") + 3))
                 komenda_telnet(" umount -f " & jaki, octantClient, 0, "")
@@ -213,6 +216,7 @@ Otaguj_IP:
         If InStr(wynik, pendrive) Then
             write_log(LANG.translate("Urządzenie " & pendrive & " zamontowane i zablokowane, kończę pracę...", False), True, True)
             MsgBox(LANG.translate("Urządzenie " & pendrive & " jest zamontowane. Prawdopodobnie nie postąpiłeś zgodnie z instrukcjami. Kończę pracę...", False), MsgBoxStyle.Critical, SCmini.tytul_aplikacji)
+            octantClient.logout()
             Exit Function
         End If
 
@@ -230,6 +234,7 @@ Otaguj_IP:
         If upload = False Then
             write_log("Nieudany uplad pliku findfs. Kończę pracę...", True, True)
             translated_msgbox("Nieudany uplad pliku findfs. Kończę pracę...", MsgBoxStyle.Critical, SCmini.tytul_aplikacji)
+            octantClient.logout()
             Exit Function
         End If
         komenda_telnet("chmod 755 /var/files/findfs", octantClient, 0, "")
@@ -238,6 +243,7 @@ Otaguj_IP:
         If upload = False Then
             write_log("Nieudany uplad pliku mkfs.ext3. Kończę pracę...", True, True)
             translated_msgbox("Nieudany uplad pliku mkfs.ext3. Kończę pracę...", MsgBoxStyle.Critical, SCmini.tytul_aplikacji)
+            octantClient.logout()
             Exit Function
         End If
         komenda_telnet("chmod 755 /var/files/mkfs.ext3", octantClient, 0, "")
@@ -249,12 +255,16 @@ Utworz_partycje:
         '*************************************************************************************************************
         If FTP_mod_zapisany = False Then
             ' From here the stick's contents are wiped. fdisk writes a new table, and both
-            ' partitions are then formatted.
-            translated_msgbox("Naciśnij OK aby oczyścić pen-a i założyć nowe partycje.", MsgBoxStyle.OkCancel, SCmini.tytul_aplikacji)
+            ' partitions are then formatted. Cancel ends the install before that.
+            If translated_msgbox("Naciśnij OK aby oczyścić pen-a i założyć nowe partycje.", MsgBoxStyle.OkCancel, SCmini.tytul_aplikacji) = MsgBoxResult.Cancel Then
+                octantClient.logout()
+                Exit Function
+            End If
             SCmini.wyswietl_status(LANG.translate("Tworzenie partycji...", False), True)
             If utworz_partycje_OCTAN(octantClient) = False Then
                 write_log(LANG.translate("Błąd tworzenia partycji, kończę pracę!!!", False), True, True)
                 MsgBox(LANG.translate("Błąd tworzenia partycji, kończę pracę!!!", False), MsgBoxStyle.Exclamation, SCmini.tytul_aplikacji)
+                octantClient.logout()
                 Exit Function
             Else
                 write_log(LANG.translate("Partycje założone poprawnie, formatowanie...", False), True, True)
@@ -309,6 +319,7 @@ Montuj_pozostale:
             If upload = False Then
                 write_log(LANG.translate("Nieudany uplad pliku E2_mod_WELVIZO.part. Kończę pracę...", False), True, True)
                 MsgBox(LANG.translate("Nieudany uplad pliku E2_mod_WELVIZO.part. Kończę pracę...", False), MsgBoxStyle.Critical, SCmini.tytul_aplikacji)
+                octantClient.logout()
                 Exit Function
             End If
         End If
@@ -334,7 +345,7 @@ Rozpakuj_E2:
         komenda_telnet("sync", octantClient, 0, "")
 
         '*************************************************************************************************************
-        octantClient.WriteLine("exit")
+        octantClient.logout()
 
         Komunikat = LANG.translate("Instalacja Enigma2 mod WELVIZO zakończona.", False) & vbNewLine
         Komunikat = Komunikat & vbNewLine & LANG.translate("W przypadku problemów z uruchomieniem tunera wyjmij pendrive. Tuner powinien uruchomić się normalnie.", False)
@@ -425,9 +436,9 @@ Rozpakuj_E2:
         If telnetclient.WriteLine("cat /proc/partitions") = False Then Return False
         odpowiedz = telnetclient.Read
         write_log(odpowiedz, True, True)
-        ' Later checks overwrite earlier ones. If pendrive & "1" appears in /proc/partitions, the
-        ' function returns True, whatever the fdisk output showed.
-        If InStr(odpowiedz, pendrive & "1") Then
+        ' Later checks overwrite earlier ones. If partition 1 appears in /proc/partitions, which
+        ' names it without "/dev/", the function returns True, whatever the fdisk output showed.
+        If InStr(odpowiedz, Mid(pendrive, 6) & "1") Then
             write_log("Partycja znaleziona", True, True)
             utworz_partycje_OCTAN = True
         End If

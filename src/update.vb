@@ -57,7 +57,7 @@ sprawdz_ip:
 
         ' Takes the first four-character window that is numeric as the version, e.g. "E2_5012.tgz"
         ' gives "5012".
-        For i = 1 To Len(SCmini.wersja_softu) - 4
+        For i = 1 To Len(SCmini.wersja_softu) - 3
             If IsNumeric(Mid(SCmini.wersja_softu, i, 4)) Then
                 SCmini.wersja_softu = Mid(SCmini.wersja_softu, i, 4)
                 Exit For
@@ -109,6 +109,7 @@ sprawdz_ip:
         If Not findos Then
             write_log(translate("Nieudany uplad pliku findfs. Kończę pracę...", False), True, True)
             MsgBox(translate("Nieudany uplad pliku findfs. Kończę pracę...", False), MsgBoxStyle.Critical, SCmini.tytul_aplikacji)
+            Kathrein.logout()
             Exit Sub
         End If
 
@@ -128,6 +129,7 @@ sprawdz_ip:
         Else
             write_log(translate("Partycja UFS910 nie znaleziona. Kończę pracę...", False), True, True)
             MsgBox(translate("Partycja z SoftUSB2 nie znaleziona. Kończę pracę...", False), MsgBoxStyle.Critical, SCmini.tytul_aplikacji)
+            Kathrein.logout()
             Exit Sub
         End If
 
@@ -143,6 +145,7 @@ sprawdz_ip:
         ' An "images" entry in the listing is the only proof that the mount worked.
         If InStr(odpowiedz, "images") < 1 Then
             translated_msgbox("Błąd montowania urządzenia. Kończę pracę...", MsgBoxStyle.Exclamation, SCmini.tytul_aplikacji)
+            Kathrein.logout()
             Exit Sub
         End If
 
@@ -155,9 +158,9 @@ sprawdz_ip:
 
         komenda_telnet("rm -f /tmp/configurator/archives/E2_mod_WELVIZO.tar.gz", Kathrein, 0, "")
 
-        ' The name is quoted so spaces or quotes stay one argument. The grep anchors at the start,
-        ' but the check below matches anywhere.
-        odpowiedz = komenda_telnet("ls -1 /tmp/configurator/images | grep " & quote_sh("^" & img_folder), Kathrein, 0, "")
+        ' The name is quoted so spaces or quotes stay one argument. The grep anchors at both ends,
+        ' so only the folder itself is listed.
+        odpowiedz = komenda_telnet("ls -1 /tmp/configurator/images | grep " & quote_sh("^" & img_folder & "$"), Kathrein, 0, "")
 
         If InStr(odpowiedz, img_folder) < 1 Then
             write_log("Brak katalogu " & img_folder & ", zakładam...", True, True)
@@ -174,6 +177,7 @@ sprawdz_ip:
 
         If Len(odpowiedz) > 0 Then
             translated_msgbox(translate("Katalog ", False) & img_folder & translate(" nie został poprawnie wyczyszczony. Spróbuj go skasować ręcznie poprzez FTP i ponów próbę instalacji", False), MsgBoxStyle.Critical, SCmini.tytul_aplikacji)
+            Kathrein.logout()
             Exit Sub
         End If
 
@@ -184,6 +188,7 @@ sprawdz_ip:
         If Not findos Then
             write_log(translate("Nieudany uplad pliku E2_mod_WELVIZO.part. Kończę pracę...", False), True, True)
             MsgBox(translate("Nieudany uplad pliku E2_mod_WELVIZO.part. Kończę pracę...", False), MsgBoxStyle.Critical, SCmini.tytul_aplikacji)
+            Kathrein.logout()
             Exit Sub
         End If
 
@@ -201,6 +206,7 @@ sprawdz_ip:
 
         If change_bootmenu = False Then
             SCmini.wyswietl_status(translate("", False), True)
+            Kathrein.logout()
         Else
             SCmini.wyswietl_status(translate("Modyfikuję BootMENU...", False), True)
             ' softusb2.sh is run relative to this directory, which relies on the same telnet
@@ -218,7 +224,7 @@ sprawdz_ip:
 
             komenda_telnet("sync", Kathrein, 0, "")
 
-            Kathrein.WriteLine("exit")
+            Kathrein.logout()
 
             Dim dodo As String = translate("Instalacja Enigma2 mod WELVIZO na SoftUSB2 zakończona. Uruchom tuner, aby aktywować BootMENU", False) & vbCrLf
 
