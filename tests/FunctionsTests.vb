@@ -33,4 +33,17 @@ Public Class FunctionsTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub Upload_with_progress_sends_all_of_a_file_under_5_KB()
+        Dim small As String = Path.GetTempFileName()
+        File.WriteAllText(small, New String("x"c, 250))
+        Using receiver As New Receiver(False), app As New App()
+            Dim sent As Boolean
+            app.Run(Sub() sent = functions.upload_with_progress("ftp://127.0.0.2/%2ftmp/small.bin", small))
+            Assert.True(sent)
+            Assert.Equal(250, New FileInfo(Path.Combine(receiver.Root, "tmp", "small.bin")).Length)
+        End Using
+        File.Delete(small)
+    End Sub
+
 End Class

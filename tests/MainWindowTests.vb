@@ -114,6 +114,22 @@ Public Class MainWindowTests
     End Sub
 
     <Fact>
+    Public Sub Cancelling_the_Octagon_wipe_leaves_the_stick_as_it_was()
+        App.Registry()
+        Using receiver As New Receiver(False, "sda1 1 8000 vfat DANE"), app As New App()
+            app.Reply("Podaj adres IP tunera", "127.0.0.2")
+            app.Reply("Wybierz dystrybucję", Receiver.Archive("E2_4321.tar.gz"))
+            app.Reply("Naciśnij OK aby oczyścić pen-a", "Cancel")
+            app.Run(Sub()
+                        app.Main.Radio_Octan.Checked = True
+                        app.Main.buttoninstalacja.PerformClick()
+                    End Sub)
+            Assert.Equal({"sda1 1 8000 vfat DANE"}, File.ReadAllLines(Path.Combine(receiver.Stick, "table")))
+            Assert.True(app.Main.Radio_Octan.Visible)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub An_empty_address_box_ends_the_task()
         App.Registry()
         Using app As New App()

@@ -69,15 +69,12 @@ Public Class Receiver
         Process.Start(New ProcessStartInfo("tar", arguments) With {.UseShellExecute = False}).WaitForExit()
     End Sub
 
-    ''' <summary>A gzip'd tar named name, over 10 KB, holding the given (path, text) files.</summary>
+    ''' <summary>A gzip'd tar named name, of a few hundred bytes, holding the given (path, text) files.</summary>
     Public Shared Function Archive(name As String, ParamArray files() As String) As String
         ' The program takes the version from the first four digits after the last "\", which under
         ' Mono is the whole path, so the folder's name has none.
         Dim folder As String = Path.Combine(Path.GetTempPath(), "scmini-archive-" & String.Concat(Guid.NewGuid().ToString("N").Select(Function(c) ChrW(AscW("g"c) + AscW(c) Mod 16))))
         Directory.CreateDirectory(Path.Combine(folder, "content"))
-        Dim filler(12 * 1024) As Byte
-        Call New Random(1).NextBytes(filler)
-        File.WriteAllBytes(Path.Combine(folder, "content", "filler.bin"), filler)
         Write(Path.Combine(folder, "content"), files)
         Dim archived As String = Path.Combine(folder, name)
         Tar("-czf """ & archived & """ -C """ & Path.Combine(folder, "content") & """ .")

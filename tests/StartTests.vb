@@ -15,11 +15,11 @@ Public Class StartTests
     End Sub
 
     <Fact>
-    Public Sub English_in_scmini_ini_translates_the_buttons()
+    Public Sub English_in_scmini_ini_translates_the_buttons_by_their_own_entry()
         Dim ini As String = Path.Combine(App.Folder, "scmini.ini")
         Dim translations As String = Path.Combine(App.Folder, "scmini.translations")
         File.WriteAllText(ini, "EN" & vbCrLf)
-        File.WriteAllText(translations, "LANGS msgEN" & vbLf & vbLf & "msgid ""Wyjście""" & vbLf & "msgEN ""Exit""" & vbLf)
+        File.WriteAllText(translations, "LANGS msgEN" & vbLf & vbLf & "msgid ""Kliknij Wyjście""" & vbLf & "msgEN ""Click Exit""" & vbLf & vbLf & "msgid ""Wyjście""" & vbLf & "msgEN ""Exit""" & vbLf)
         Try
             Using app As New App()
                 Assert.Equal("Exit", app.Main.Buttonexit.Text)
