@@ -154,8 +154,8 @@ Namespace MinimalisticTelnet
         End Property
 
         ''' <summary>
-        ''' 0xFF starts a telnet command. For DO, DONT, WILL and WONT (FD, FE, FB, FC) the option
-        ''' byte is read and answered.
+        ''' IAC starts a telnet command. For DO, DONT, WILL and WONT the option byte is read and
+        ''' answered.
         ''' </summary>
         Private Sub ParseTelnet(ByVal sb As System.Text.StringBuilder)
             While tcpSocket.Available > 0
@@ -163,27 +163,27 @@ Namespace MinimalisticTelnet
                 Select Case input
                     ' End of stream adds nothing.
                     Case -1
-                    Case &HFF
+                    Case Verbs.IAC
                         Dim inputverb As Integer = tcpSocket.GetStream().ReadByte()
 
                         If inputverb = -1 Then Exit Select
                         Select Case inputverb
-                            Case &HFF
+                            Case Verbs.IAC
                                 sb.Append(Chr(inputverb))
-                            Case &HFD, &HFE, &HFB, &HFC
+                            Case Verbs.DO, Verbs.DONT, Verbs.WILL, Verbs.WONT
 
                                 Dim inputoption As Integer = tcpSocket.GetStream().ReadByte()
                                 If inputoption = -1 Then Exit Select
-                                tcpSocket.GetStream().WriteByte(&HFF)
-                                ' Option 3 is accepted: DO is answered with WILL, the others with
-                                ' DO. Every other option is refused with WONT for DO and DONT
+                                tcpSocket.GetStream().WriteByte(Verbs.IAC)
+                                ' SGA is accepted: DO is answered with WILL, the others with DO.
+                                ' Every other option is refused with WONT for DO and DONT
                                 ' otherwise.
-                                If inputoption = &H3 Then
-                                    tcpSocket.GetStream().WriteByte(If(inputverb = &HFD, _
-                                        &HFB, &HFD))
+                                If inputoption = Options.SGA Then
+                                    tcpSocket.GetStream().WriteByte(If(inputverb = Verbs.DO, _
+                                        Verbs.WILL, Verbs.DO))
                                 Else
-                                    tcpSocket.GetStream().WriteByte(If(inputverb = &HFD, _
-                                        &HFC, &HFE))
+                                    tcpSocket.GetStream().WriteByte(If(inputverb = Verbs.DO, _
+                                        Verbs.WONT, Verbs.DONT))
                                 End If
                                 tcpSocket.GetStream().WriteByte(inputoption)
                             Case Else
