@@ -68,7 +68,7 @@ Public Class SCmini
         'okno powitalne
         pytanie = LANG.translate("UWAGA: W przypadku wystąpienia jakichkolwiek problemów z wykorzystaniem programu, prosimy postępować zgodnie z opisem w pliku akcje.log", False)
         pytanie &= vbNewLine & vbNewLine & LANG.translate("Kluczowym dla poprawności działania programu, jest wykonywanie WSZYSTKICH opisanych kroków, nawet, jeśli wydają się niepotrzebne.", False)
-        MsgBox(pytanie, 48, tytul_aplikacji)
+        MsgBox(pytanie, MsgBoxStyle.Exclamation, tytul_aplikacji)
 
         ustawienia_odp = MsgBox(LANG.translate("Czy chcesz wykonać instalację na EXT3?", False), MsgBoxStyle.Question + MsgBoxStyle.YesNo, tytul_aplikacji)
         If ustawienia_odp = MsgBoxResult.No Then
@@ -186,7 +186,7 @@ dalej:
         End If
 
 
-        If typ_usb = "usb" Then MsgBox(LANG.translate("Podłącz pendrive do slotu USB tunera i naciśnij OK", False), 0 + 0, tytul_aplikacji)
+        If typ_usb = "usb" Then MsgBox(LANG.translate("Podłącz pendrive do slotu USB tunera i naciśnij OK", False), MsgBoxStyle.OkOnly, tytul_aplikacji)
 
         TextBoxstatus.Visible = True
         Me.Refresh()
@@ -757,7 +757,7 @@ dalej:
 
         pytanie = LANG.translate("UWAGA: W przypadku wystąpienia jakichkolwiek problemów z wykorzystaniem programu, prosimy postępować zgodnie z opisem w pliku akcje.log", False)
         pytanie &= vbNewLine & vbNewLine & LANG.translate("Kluczowym dla poprawności działania programu, jest wykonywanie WSZYSTKICH opisanych kroków, nawet, jeśli wydają się niepotrzebne.", False)
-        MsgBox(pytanie, 48, tytul_aplikacji)
+        MsgBox(pytanie, MsgBoxStyle.Exclamation, tytul_aplikacji)
 
         'wybór pliku image
         nazwa_image = image_2_upload()
