@@ -602,12 +602,12 @@ dalej:
             mac_downloaded = Trim(Mid(mac_downloaded, 1, InStr(mac_downloaded, vbCr) - 1))
             mac_downloaded = Replace(mac_downloaded, " ", "")
             mac_downloaded = Replace(mac_downloaded, ":", "_")
-            Dim predkosc As Boolean = True
+            Dim zly_mac As Boolean = True
             ' The warning is shown unless the MAC contains "0_50" or, ignoring case, "0_1d".
-            If InStr(mac_downloaded, "0_50") <> 0 Then predkosc = False
-            If InStr(LCase(mac_downloaded), "0_1d") <> 0 Then predkosc = False
+            If InStr(mac_downloaded, "0_50") <> 0 Then zly_mac = False
+            If InStr(LCase(mac_downloaded), "0_1d") <> 0 Then zly_mac = False
 
-            If predkosc Then
+            If zly_mac Then
                 translated_msgbox("Prawdopodobnie masz źle ustawiony adres MAC!" & vbCrLf & "Więcej info znajdziesz w logu.", MsgBoxStyle.Exclamation, tytul_aplikacji)
                 write_log(LANG.translate("Prawdopodobnie masz źle ustawiony adres MAC!Twój adres to: ", False) & mac_downloaded, True, True)
                 write_log(LANG.translate("Odczytaj poprawny adres ze złącza SCART wewnątrz obudowy. Przy chwili cierpliwości można to zrobić bez rozkręcania tunera", False), True, True)
@@ -976,7 +976,7 @@ dalej:
     End Sub
 
 
-    Private Sub Button_backup_restore_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button_advanced.Click
+    Private Sub Button_advanced_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button_advanced.Click
         Radio_ipbox.Visible = False
         Radio_kathrein.Visible = False
         Radio_Octan.Visible = False
