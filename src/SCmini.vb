@@ -59,7 +59,7 @@ Public Class SCmini
 
 
         Dim ustawienia_odp As MsgBoxResult
-        Dim construct, nazwa_image, podaj_ip As String
+        Dim odpowiedz, nazwa_image, podaj_ip As String
         Dim adres_bramy, adres_maski As String
         Dim czyFAT As Boolean = False
         Dim typ_usb As String = "usb"
@@ -201,16 +201,15 @@ dalej:
 
         write_log(LANG.translate("Status podłączenia: ", False) & logged_in, True, True)
 
-        construct = ""
-        construct = komenda_telnet("ps", telnet_kathrein, 0, "")
+        odpowiedz = komenda_telnet("ps", telnet_kathrein, 0, "")
         ' webepg.sh and lua are stopped when webepg shows in the process list.
-        If InStr(construct, "webepg") Then
+        If InStr(odpowiedz, "webepg") Then
             komenda_telnet("killall webepg.sh", telnet_kathrein, 0, "")
             komenda_telnet("killall lua", telnet_kathrein, 0, "")
         End If
 
         ' A running pvrmain only triggers a warning; the run continues.
-        If InStr(construct, "./pvrmain") Then
+        If InStr(odpowiedz, "./pvrmain") Then
             write_log(LANG.translate("Tuner jest uruchomiony!!!", False), True, True)
             MsgBox(LANG.translate("Tuner jest uruchomiony. Może to zakłócić działanie programu", False), MsgBoxStyle.Exclamation, tytul_aplikacji)
         Else
@@ -219,10 +218,9 @@ dalej:
 
         'sprawdzamy co jest zainstalowane
         wyswietl_status(LANG.translate("Sprawdzanie konfiguracji...", False))
-        construct = ""
-        construct = komenda_telnet("cat /proc/partitions", telnet_kathrein, 0, "")
+        odpowiedz = komenda_telnet("cat /proc/partitions", telnet_kathrein, 0, "")
         ' Without an sda entry in /proc/partitions there is no drive to work on, so the run stops.
-        If InStr(construct, "sda") Then
+        If InStr(odpowiedz, "sda") Then
             write_log(LANG.translate("Znaleziono urządzenie /dev/sda", False), True, True)
         Else
             write_log(LANG.translate("Nie znaleziono urządzenia /dev/sda, kończę pracę...", False), True, True)
@@ -232,27 +230,27 @@ dalej:
         End If
 
 
-        construct = komenda_telnet(" mount | grep ""/dev/sda""", telnet_kathrein, 0, "")
-        If InStr(construct, "sda1") Then
+        odpowiedz = komenda_telnet(" mount | grep ""/dev/sda""", telnet_kathrein, 0, "")
+        If InStr(odpowiedz, "sda1") Then
             'jest zapewne standardowa partycja
             wyswietl_status(LANG.translate("Odmontowywanie /dev/sda1...", False))
             write_log(LANG.translate("Odmontowywanie /dev/sda1...", False), True, True)
             Dim partycja As String = ""
             ' Each pass starts at the next /dev/sda1 line, unmounts its mount point and cuts the text
             ' after its "type" word. The loop ends when no "/dev/sda1" is left in the remaining text.
-            Do While InStr(construct, "/dev/sda1")
-                construct = Mid(construct, InStr(construct, "/dev/sda1"))
-                partycja = Mid(construct, 1, InStr(construct, "type") - 2)
-                partycja = Mid(partycja, InStr(construct, "on") + 3)
+            Do While InStr(odpowiedz, "/dev/sda1")
+                odpowiedz = Mid(odpowiedz, InStr(odpowiedz, "/dev/sda1"))
+                partycja = Mid(odpowiedz, 1, InStr(odpowiedz, "type") - 2)
+                partycja = Mid(partycja, InStr(odpowiedz, "on") + 3)
                 komenda_telnet(" umount -f " & partycja, telnet_kathrein, 0, "")
-                construct = Mid(construct, InStr(construct, "type") + 1)
+                odpowiedz = Mid(odpowiedz, InStr(odpowiedz, "type") + 1)
             Loop
         End If
 
         ' Re-checks after unmounting. Any /dev/sda mount still present stops the run before
         ' partitioning or formatting.
-        construct = komenda_telnet(" mount | grep ""/dev/sd""", telnet_kathrein, 0, "")
-        If InStr(construct, "sda") Then
+        odpowiedz = komenda_telnet(" mount | grep ""/dev/sd""", telnet_kathrein, 0, "")
+        If InStr(odpowiedz, "sda") Then
             'cos jest nadal zamontowane a do tego moglo albo jest zabezpieczone haslem
             write_log(LANG.translate("Urządzenie /dev/sda zamontowane i zablokowane, kończę pracę...", False), True, True)
             MsgBox(LANG.translate("Urządzenie /dev/sda jest zamontowane. Prawdopodobnie nie postąpiłeś zgodnie z instrukcjami. Kończę pracę...", False), MsgBoxStyle.Critical, tytul_aplikacji)
@@ -274,10 +272,10 @@ dalej:
 
         Else
             komenda_telnet("chmod 755 /tmp/findfs", telnet_kathrein, 0, "")
-            construct = komenda_telnet("/tmp/findfs LABEL=UFS910", telnet_kathrein, 0, "")
+            odpowiedz = komenda_telnet("/tmp/findfs LABEL=UFS910", telnet_kathrein, 0, "")
             ' Only /dev/sda1 carrying the UFS910 label counts as an existing partition. Reusing it
             ' skips only partition creation; the format step below runs either way.
-            If InStr(construct, "/dev/sda1") Then
+            If InStr(odpowiedz, "/dev/sda1") Then
                 write_log("Partycja rozpoznana", True, True)
                 ustawienia_odp = translated_msgbox("Znaleziono partycję UFS910. Czy chcesz ją użyć?", MsgBoxStyle.Question + MsgBoxStyle.YesNo, nazwa_softu)
                 If ustawienia_odp = MsgBoxResult.Yes Then
@@ -361,9 +359,9 @@ dalej:
 
 
                 komenda_telnet("chmod 755 /tmp/findfs", telnet_kathrein, 0, "")
-                construct = komenda_telnet("/tmp/findfs LABEL=UFS910", telnet_kathrein, 0, "")
+                odpowiedz = komenda_telnet("/tmp/findfs LABEL=UFS910", telnet_kathrein, 0, "")
                 ' A missing label after formatting is only logged; installation continues.
-                If InStr(construct, "/dev/sda1") Then
+                If InStr(odpowiedz, "/dev/sda1") Then
                     write_log(LANG.translate("Partycja sformatowana poprawnie", False), True, True)
                 Else
                     write_log(LANG.translate("Partycja po formatowaniu nie będzie prawdopodobnie widoczna przez SoftUSB2.", False), True, True)
@@ -417,8 +415,8 @@ dalej:
             ' exist and be empty. The FAT install builds .part and .uImage files with mkimage
             ' instead.
             If czyFAT = False Then
-                construct = komenda_telnet("ls /tmp/configurator/images", telnet_kathrein, 0, "")
-                If InStr(construct, "E2_mod_WELVIZO.image") < 1 Then
+                odpowiedz = komenda_telnet("ls /tmp/configurator/images", telnet_kathrein, 0, "")
+                If InStr(odpowiedz, "E2_mod_WELVIZO.image") < 1 Then
                     write_log("Brak katalogu E2_mod_WELVIZO.image, zakładam...", True, True)
                     komenda_telnet("mkdir /tmp/configurator/images/E2_mod_WELVIZO.image", telnet_kathrein, 0, "")
                 Else
@@ -426,12 +424,12 @@ dalej:
                     komenda_telnet("rm -fr /tmp/configurator/images/E2_mod_WELVIZO.image/*", telnet_kathrein, 0, "")
                 End If
 
-                construct = komenda_telnet("ls /tmp/configurator/images/E2_mod_WELVIZO.image", telnet_kathrein, 0, "")
+                odpowiedz = komenda_telnet("ls /tmp/configurator/images/E2_mod_WELVIZO.image", telnet_kathrein, 0, "")
                 ' Keeps the text up to the last line feed and drops carriage returns. Anything
                 ' left means the directory still has entries, and the run stops.
-                construct = Mid(construct, 1, InStrRev(construct, vbLf) - 1)
-                construct = Replace(construct, vbCr, "")
-                If Len(construct) > 0 Then
+                odpowiedz = Mid(odpowiedz, 1, InStrRev(odpowiedz, vbLf) - 1)
+                odpowiedz = Replace(odpowiedz, vbCr, "")
+                If Len(odpowiedz) > 0 Then
                     translated_msgbox("Katalog E2_mod_WELVIZO.image nie został poprawnie wyczyszczony. Spróbuj go skasować ręcznie poprzez FTP i ponów próbę instalacji", MsgBoxStyle.Critical, tytul_aplikacji)
                     telnet_kathrein.logout()
                     Exit Sub
@@ -460,9 +458,9 @@ dalej:
                 wyswietl_status("Tworzenie image softusb2...")
                 ' mkimage and mkswap are run from the softusb2 directory, because the ../archives
                 ' and ../images arguments are relative to it.
-                construct = komenda_telnet("cd /tmp/configurator/softusb2", telnet_kathrein, 0, "")
-                construct = komenda_telnet("./softusb2.sh mkimage ../archives/E2_mod_WELVIZO.tar.gz ../images/E2_mod_WELVIZO " & rozmiar_img, telnet_kathrein, 300, "Tworzę image")
-                construct = komenda_telnet("rm -f /tmp/configurator/archives/E2_mod_WELVIZO.tar.gz", telnet_kathrein, 0, "")
+                odpowiedz = komenda_telnet("cd /tmp/configurator/softusb2", telnet_kathrein, 0, "")
+                odpowiedz = komenda_telnet("./softusb2.sh mkimage ../archives/E2_mod_WELVIZO.tar.gz ../images/E2_mod_WELVIZO " & rozmiar_img, telnet_kathrein, 300, "Tworzę image")
+                odpowiedz = komenda_telnet("rm -f /tmp/configurator/archives/E2_mod_WELVIZO.tar.gz", telnet_kathrein, 0, "")
 
                 komenda_telnet("sync", telnet_kathrein, 0, "")
                 wyswietl_status("Image softusb2 utworzone.")
@@ -470,26 +468,26 @@ dalej:
 
                 'sprawdzamy czy jest plik swap jezeli nie to robimy go komenda: ./softusb2.sh mkswap 80 (80 MBytes)
                 wyswietl_status("Tworzenie pliku SWAP...")
-                construct = komenda_telnet("./softusb2.sh mkswap 128", telnet_kathrein, 300, "Tworzę SWAP")
+                odpowiedz = komenda_telnet("./softusb2.sh mkswap 128", telnet_kathrein, 300, "Tworzę SWAP")
                 komenda_telnet("sync", telnet_kathrein, 0, "")
                 System.Threading.Thread.Sleep(100)
                 ' Both E2_mod_WELVIZO.part and E2_mod_WELVIZO.uImage must exist, or the run
                 ' stops before the boot menu is set.
-                construct = komenda_telnet("ls /tmp/configurator/images/E2_mod_WELVIZO.*", telnet_kathrein, 0, "")
-                If InStr(construct, "part") < 1 Then
+                odpowiedz = komenda_telnet("ls /tmp/configurator/images/E2_mod_WELVIZO.*", telnet_kathrein, 0, "")
+                If InStr(odpowiedz, "part") < 1 Then
                     MsgBox("Tworzenie image softusb2 nieudane, brak pliku E2_mod_WELVIZO.part. Kończę..", MsgBoxStyle.Exclamation)
                     telnet_kathrein.logout()
                     Exit Sub
                 End If
-                If InStr(construct, "uImage") < 1 Then
+                If InStr(odpowiedz, "uImage") < 1 Then
                     MsgBox("Tworzenie image softusb2 nieudane, brak pliku E2_mod_WELVIZO.uImage. Kończę..", MsgBoxStyle.Exclamation)
                     telnet_kathrein.logout()
                     Exit Sub
                 End If
 
                 'sprawdzamy czy jest plik swap jezeli nie to robimy go komenda: ./softusb2.sh mkswap 80 (80 MBytes)
-                construct = komenda_telnet("ls /tmp/configurator/softusb2/swap.*", telnet_kathrein, 0, "")
-                If InStr(construct, "swap.part") < 1 Then
+                odpowiedz = komenda_telnet("ls /tmp/configurator/softusb2/swap.*", telnet_kathrein, 0, "")
+                If InStr(odpowiedz, "swap.part") < 1 Then
                     MsgBox("Tworzenie pliku swap nieudane, brak pliku swap.part. Kończę..", MsgBoxStyle.Exclamation)
                     telnet_kathrein.logout()
                     Exit Sub
@@ -505,23 +503,23 @@ dalej:
 
             'sprawdzam parametry sieci
             wyswietl_status(LANG.translate("Szukanie maski...", False))
-            construct = komenda_telnet("ifconfig", telnet_kathrein, 0, "")
-            construct = Mid(construct, InStr(construct, "Mask:") + 5)
-            construct = Mid(construct, 1, InStr(construct, vbLf) - 1)
-            construct = Replace(construct, vbCr, "")
-            adres_maski = construct
+            odpowiedz = komenda_telnet("ifconfig", telnet_kathrein, 0, "")
+            odpowiedz = Mid(odpowiedz, InStr(odpowiedz, "Mask:") + 5)
+            odpowiedz = Mid(odpowiedz, 1, InStr(odpowiedz, vbLf) - 1)
+            odpowiedz = Replace(odpowiedz, vbCr, "")
+            adres_maski = odpowiedz
             write_log(LANG.translate("Znaleziona maska: ", False) & adres_maski, True, True)
             wyswietl_status(LANG.translate("Szukanie bramy...", False))
-            construct = komenda_telnet("route", telnet_kathrein, 0, "")
-            construct = Mid(construct, InStr(construct, "default") + 7)
-            construct = LTrim(construct)
-            construct = Mid(construct, 1, InStr(construct, " ") - 1)
-            adres_bramy = construct
+            odpowiedz = komenda_telnet("route", telnet_kathrein, 0, "")
+            odpowiedz = Mid(odpowiedz, InStr(odpowiedz, "default") + 7)
+            odpowiedz = LTrim(odpowiedz)
+            odpowiedz = Mid(odpowiedz, 1, InStr(odpowiedz, " ") - 1)
+            adres_bramy = odpowiedz
             write_log(LANG.translate("Znaleziona brama: ", False) & adres_bramy, True, True)
             write_log(LANG.translate("Sprawdzenie, czy brama odpowiada", True), True, True)
-            construct = komenda_telnet("ping -c 1 " & adres_bramy & " | grep ""PING""", telnet_kathrein, 0, "")
-            If InStr(construct, "PING") Then
-                adres_bramy = Mid(construct, InStr(construct, "(") + 1)
+            odpowiedz = komenda_telnet("ping -c 1 " & adres_bramy & " | grep ""PING""", telnet_kathrein, 0, "")
+            If InStr(odpowiedz, "PING") Then
+                adres_bramy = Mid(odpowiedz, InStr(odpowiedz, "(") + 1)
                 adres_bramy = Mid(adres_bramy, 1, InStr(adres_bramy, ")") - 1)
                 write_log(LANG.translate("Potwierdzony adres bramy: ", False) & adres_bramy, True, True)
             Else
@@ -539,47 +537,47 @@ dalej:
             komenda_telnet("cd /tmp/configurator/softusb2", telnet_kathrein, 0, "")
 
             ' t4_uboot is empty unless set elsewhere, so this normally runs "install 2nd".
-            construct = komenda_telnet("./softusb2.sh install 2nd" & t4_uboot, telnet_kathrein, 0, "")
-            construct = komenda_telnet("./softusb2.sh set net " & adres_ip & " " & adres_maski & " " & adres_bramy & " " & adres_dns_kathrein, telnet_kathrein, 0, "")
+            odpowiedz = komenda_telnet("./softusb2.sh install 2nd" & t4_uboot, telnet_kathrein, 0, "")
+            odpowiedz = komenda_telnet("./softusb2.sh set net " & adres_ip & " " & adres_maski & " " & adres_bramy & " " & adres_dns_kathrein, telnet_kathrein, 0, "")
 
             If czyFAT = True Then
-                construct = komenda_telnet("./softusb2.sh set device usb fat UFS910", telnet_kathrein, 0, "")
+                odpowiedz = komenda_telnet("./softusb2.sh set device usb fat UFS910", telnet_kathrein, 0, "")
             Else
-                construct = komenda_telnet("./softusb2.sh set device " & typ_usb & " ext UFS910", telnet_kathrein, 0, "")
+                odpowiedz = komenda_telnet("./softusb2.sh set device " & typ_usb & " ext UFS910", telnet_kathrein, 0, "")
             End If
             wyswietl_status(LANG.translate("Tworzenie BootMENU...", False))
             komenda_telnet("cd /tmp/configurator/softusb2", telnet_kathrein, 0, "")
-            construct = komenda_telnet("./softusb2.sh set bootmenu 2 5", telnet_kathrein, 0, "")
+            odpowiedz = komenda_telnet("./softusb2.sh set bootmenu 2 5", telnet_kathrein, 0, "")
 
             ' Entry 1 boots the flash software chosen above. For pvr202 an extra boot-argument
             ' variable is also set.
-            construct = komenda_telnet("./softusb2.sh set flash " & typ_pvr, telnet_kathrein, 0, "")
+            odpowiedz = komenda_telnet("./softusb2.sh set flash " & typ_pvr, telnet_kathrein, 0, "")
             If typ_pvr = "pvr202" Then
                 'wariant dla pod standardowy uboot i pvr202 i wyzej
-                construct = komenda_telnet("./softusb2.sh set env bootargspvr202 'set bootargs $bootargs  mem=41m bigphysarea=2728 coprocessor_mem=2m@0x04000000,2m@0x04200000'", telnet_kathrein, 0, "")
+                odpowiedz = komenda_telnet("./softusb2.sh set env bootargspvr202 'set bootargs $bootargs  mem=41m bigphysarea=2728 coprocessor_mem=2m@0x04000000,2m@0x04200000'", telnet_kathrein, 0, "")
             End If
             ' The menu label is wrapped in single quotes because it contains spaces, e.g. 'Flash
             ' WELVIZO 2,02'.
-            construct = komenda_telnet("./softusb2.sh set image 1 '" & bootmenuitem1 & "' " & typ_pvr & " flash", telnet_kathrein, 0, "")
+            odpowiedz = komenda_telnet("./softusb2.sh set image 1 '" & bootmenuitem1 & "' " & typ_pvr & " flash", telnet_kathrein, 0, "")
             ' FAT points entry 2 at the image files built by mkimage; EXT3 points it at the
             ' unpacked directory on the UFS910 partition.
             If czyFAT = True Then
                 If wersja_softu = "" Then
-                    construct = komenda_telnet("./softusb2.sh set image 2 'WELVIZO Enigma2' e2 softusb '../images/E2_mod_WELVIZO'", telnet_kathrein, 0, "")
+                    odpowiedz = komenda_telnet("./softusb2.sh set image 2 'WELVIZO Enigma2' e2 softusb '../images/E2_mod_WELVIZO'", telnet_kathrein, 0, "")
                 Else
-                    construct = komenda_telnet("./softusb2.sh set image 2 'WELVIZO E2-" & wersja_softu & "' e2 softusb '../images/E2_mod_WELVIZO'", telnet_kathrein, 0, "")
+                    odpowiedz = komenda_telnet("./softusb2.sh set image 2 'WELVIZO E2-" & wersja_softu & "' e2 softusb '../images/E2_mod_WELVIZO'", telnet_kathrein, 0, "")
                 End If
             Else
                 If wersja_softu = "" Then
-                    construct = komenda_telnet("./softusb2.sh set image 2 'WELVIZO Enigma2' e2 partdir '/images/E2_mod_WELVIZO.image' UFS910", telnet_kathrein, 0, "")
+                    odpowiedz = komenda_telnet("./softusb2.sh set image 2 'WELVIZO Enigma2' e2 partdir '/images/E2_mod_WELVIZO.image' UFS910", telnet_kathrein, 0, "")
                 Else
-                    construct = komenda_telnet("./softusb2.sh set image 2 'WELVIZO E2-" & wersja_softu & "' e2 partdir '/images/E2_mod_WELVIZO.image' UFS910", telnet_kathrein, 0, "")
+                    odpowiedz = komenda_telnet("./softusb2.sh set image 2 'WELVIZO E2-" & wersja_softu & "' e2 partdir '/images/E2_mod_WELVIZO.image' UFS910", telnet_kathrein, 0, "")
                 End If
             End If
 
-            construct = komenda_telnet("./softusb2.sh status", telnet_kathrein, 0, "")
+            odpowiedz = komenda_telnet("./softusb2.sh status", telnet_kathrein, 0, "")
             ' Makes entry 2, the newly installed image, the one marked as last booted.
-            construct = komenda_telnet("./softusb2.sh set lastboot 2", telnet_kathrein, 0, "")
+            odpowiedz = komenda_telnet("./softusb2.sh set lastboot 2", telnet_kathrein, 0, "")
             komenda_telnet("sync", telnet_kathrein, 0, "")
 
             ' Ends the telnet shell session; no further commands are sent on this connection.
@@ -827,14 +825,13 @@ dalej:
 
         write_log(LANG.translate("Status podłączenia: ", False) & logged_in, True, True)
 
-        Dim construct As String = ""
-        construct = komenda_telnet("ps", telnet_kathrein, 0, "")
-        If InStr(construct, "webepg") Then
+        Dim odpowiedz As String = komenda_telnet("ps", telnet_kathrein, 0, "")
+        If InStr(odpowiedz, "webepg") Then
             komenda_telnet("killall webepg.sh", telnet_kathrein, 0, "")
             komenda_telnet("killall lua", telnet_kathrein, 0, "")
         End If
 
-        If InStr(construct, "./pvrmain") Then
+        If InStr(odpowiedz, "./pvrmain") Then
             write_log(LANG.translate("Tuner jest uruchomiony!!!", False), True, True)
             MsgBox(LANG.translate("Tuner jest uruchomiony. Może to zakłócić działanie programu", False), MsgBoxStyle.Exclamation, tytul_aplikacji)
         Else
@@ -851,12 +848,12 @@ dalej:
         Else
             komenda_telnet("chmod 755 /tmp/findfs", telnet_kathrein, 0, "")
 
-            construct = komenda_telnet("/tmp/findfs LABEL=UFS910", telnet_kathrein, 0, "")
+            odpowiedz = komenda_telnet("/tmp/findfs LABEL=UFS910", telnet_kathrein, 0, "")
 
             ' Takes the first "/dev/sd..." line of findfs output without line breaks. Example:
             ' "/dev/sda1\r\n" gives "/dev/sda1".
-            If InStr(construct, "/dev/sd") Then
-                partycja = Mid(construct, InStr(construct, "/dev/sd"))
+            If InStr(odpowiedz, "/dev/sd") Then
+                partycja = Mid(odpowiedz, InStr(odpowiedz, "/dev/sd"))
                 partycja = Mid(partycja, 1, InStr(partycja, vbLf) - 1)
                 partycja = Replace(partycja, vbCr, "")
                 partycja = Replace(partycja, vbLf, "")
@@ -880,11 +877,11 @@ dalej:
                 komenda_telnet("mount " & partycja & " /tmp/configurator -t ext3", telnet_kathrein, 0, "")
             End If
 
-            construct = komenda_telnet("ls /tmp/configurator", telnet_kathrein, 0, "")
+            odpowiedz = komenda_telnet("ls /tmp/configurator", telnet_kathrein, 0, "")
 
             ' If "images" is missing from the mount point, the mount is taken as failed, before
             ' anything is deleted.
-            If InStr(construct, "images") < 1 Then
+            If InStr(odpowiedz, "images") < 1 Then
                 translated_msgbox("Błąd montowania urządzenia. Kończę pracę...", MsgBoxStyle.Exclamation, tytul_aplikacji)
                 telnet_kathrein.logout()
                 Exit Sub
@@ -916,38 +913,38 @@ dalej:
 
             wyswietl_status("Tworzenie image softusb2...")
 
-            construct = komenda_telnet("cd /tmp/configurator/softusb2", telnet_kathrein, 0, "")
-            construct = komenda_telnet("./softusb2.sh mkimage ../archives/E2_mod_WELVIZO.tar.gz ../images/E2_mod_WELVIZO " & rozmiar_img, telnet_kathrein, 300, "Tworzę image")
+            odpowiedz = komenda_telnet("cd /tmp/configurator/softusb2", telnet_kathrein, 0, "")
+            odpowiedz = komenda_telnet("./softusb2.sh mkimage ../archives/E2_mod_WELVIZO.tar.gz ../images/E2_mod_WELVIZO " & rozmiar_img, telnet_kathrein, 300, "Tworzę image")
 
-            construct = komenda_telnet("rm -f /tmp/configurator/archives/E2_mod_WELVIZO.tar.gz", telnet_kathrein, 0, "")
+            odpowiedz = komenda_telnet("rm -f /tmp/configurator/archives/E2_mod_WELVIZO.tar.gz", telnet_kathrein, 0, "")
 
             komenda_telnet("sync", telnet_kathrein, 0, "")
             wyswietl_status("Image softusb2 utworzone.")
             System.Threading.Thread.Sleep(1000)
 
-            construct = komenda_telnet("ls /tmp/configurator/images/E2_mod_WELVIZO.*", telnet_kathrein, 0, "")
-            If InStr(construct, "part") < 1 Then
+            odpowiedz = komenda_telnet("ls /tmp/configurator/images/E2_mod_WELVIZO.*", telnet_kathrein, 0, "")
+            If InStr(odpowiedz, "part") < 1 Then
                 MsgBox("Tworzenie image softusb2 nieudane, brak pliku E2_mod_WELVIZO.part. Kończę..", MsgBoxStyle.Exclamation)
                 telnet_kathrein.logout()
                 Exit Sub
             End If
-            If InStr(construct, "uImage") < 1 Then
+            If InStr(odpowiedz, "uImage") < 1 Then
                 MsgBox("Tworzenie image softusb2 nieudane, brak pliku E2_mod_WELVIZO.uImage. Kończę..", MsgBoxStyle.Exclamation)
                 telnet_kathrein.logout()
                 Exit Sub
             End If
             'sprawdzamy czy jest plik swap jezeli nie to robimy go komenda: ./softusb2.sh mkswap 80 (80 MBytes)
-            construct = komenda_telnet("ls /tmp/configurator/softusb2/swap.*", telnet_kathrein, 0, "")
+            odpowiedz = komenda_telnet("ls /tmp/configurator/softusb2/swap.*", telnet_kathrein, 0, "")
 
             ' Unlike the install path, swap is created only when swap.part is missing, so an
             ' existing swap file is kept.
-            If InStr(construct, "swap.part") < 1 Then
+            If InStr(odpowiedz, "swap.part") < 1 Then
                 wyswietl_status("Tworzenie pliku SWAP...")
-                construct = komenda_telnet("./softusb2.sh mkswap 128", telnet_kathrein, 300, "Tworzę SWAP")
+                odpowiedz = komenda_telnet("./softusb2.sh mkswap 128", telnet_kathrein, 300, "Tworzę SWAP")
                 komenda_telnet("sync", telnet_kathrein, 0, "")
                 System.Threading.Thread.Sleep(100)
-                construct = komenda_telnet("ls /tmp/configurator/softusb2/swap.*", telnet_kathrein, 0, "")
-                If InStr(construct, "swap.part") < 1 Then
+                odpowiedz = komenda_telnet("ls /tmp/configurator/softusb2/swap.*", telnet_kathrein, 0, "")
+                If InStr(odpowiedz, "swap.part") < 1 Then
                     MsgBox("Tworzenie pliku swap nieudane, brak pliku swap.part. Kończę..", MsgBoxStyle.Exclamation)
                     telnet_kathrein.logout()
                     Exit Sub
@@ -955,11 +952,11 @@ dalej:
             End If
 
             If wersja_softu = "" Then
-                construct = komenda_telnet("./softusb2.sh set image 2 'WELVIZO Enigma2' e2 softusb '../images/E2_mod_WELVIZO'", telnet_kathrein, 0, "")
+                odpowiedz = komenda_telnet("./softusb2.sh set image 2 'WELVIZO Enigma2' e2 softusb '../images/E2_mod_WELVIZO'", telnet_kathrein, 0, "")
             Else
-                construct = komenda_telnet("./softusb2.sh set image 2 'WELVIZO E2-" & wersja_softu & "' e2 softusb '../images/E2_mod_WELVIZO'", telnet_kathrein, 0, "")
+                odpowiedz = komenda_telnet("./softusb2.sh set image 2 'WELVIZO E2-" & wersja_softu & "' e2 softusb '../images/E2_mod_WELVIZO'", telnet_kathrein, 0, "")
             End If
-            construct = komenda_telnet("./softusb2.sh set lastboot 2", telnet_kathrein, 0, "")
+            odpowiedz = komenda_telnet("./softusb2.sh set lastboot 2", telnet_kathrein, 0, "")
             komenda_telnet("sync", telnet_kathrein, 0, "")
 
             telnet_kathrein.logout()
