@@ -51,7 +51,7 @@ sprawdz_ip:
         ' The address is stored only after the receiver has answered.
         My.Computer.Registry.SetValue("HKEY_CURRENT_USER\SCmini", "IP", KathIP)
 
-        Dim findos As Boolean
+        Dim is_uploaded As Boolean
 
         SCmini.wersja_softu = Mid(soft_2_upload, InStrRev(soft_2_upload, "\") + 1)
 
@@ -74,11 +74,11 @@ sprawdz_ip:
 
         Dim Kathrein As New TelnetConnection(KathIP, 23)
 
-        Dim maketxt As [String]
+        Dim logged_in As String
 
-        maketxt = Kathrein.Login("root", "kathrein", 350)
+        logged_in = Kathrein.Login("root", "kathrein", 350)
 
-        write_log(translate("Status podłączenia: ", False) & maketxt, True, True)
+        write_log(translate("Status podłączenia: ", False) & logged_in, True, True)
 
         Dim linijka As String = ""
         Dim odpowiedz As String = ""
@@ -104,9 +104,9 @@ sprawdz_ip:
 
         ' "%2f" encodes a leading slash, so the FTP path starts at the root and not at the login
         ' directory.
-        findos = upload_file_2_kathrein("ftp://" & KathIP & "/%2ftmp/findfs", AktualnyKat & "\files\findfs", "root", "kathrein")
+        is_uploaded = upload_file_2_kathrein("ftp://" & KathIP & "/%2ftmp/findfs", AktualnyKat & "\files\findfs", "root", "kathrein")
 
-        If Not findos Then
+        If Not is_uploaded Then
             write_log(translate("Nieudany uplad pliku findfs. Kończę pracę...", False), True, True)
             MsgBox(translate("Nieudany uplad pliku findfs. Kończę pracę...", False), MsgBoxStyle.Critical, SCmini.tytul_aplikacji)
             Kathrein.logout()
@@ -183,9 +183,9 @@ sprawdz_ip:
 
         SCmini.wyswietl_status("Nagrywanie E2 mod WELVIZO", True)
 
-        findos = upload_with_progress("ftp://" & KathIP & "/%2ftmp/configurator/archives/E2_mod_WELVIZO.tar.gz", soft_2_upload, "root", "kathrein")
+        is_uploaded = upload_with_progress("ftp://" & KathIP & "/%2ftmp/configurator/archives/E2_mod_WELVIZO.tar.gz", soft_2_upload, "root", "kathrein")
 
-        If Not findos Then
+        If Not is_uploaded Then
             write_log(translate("Nieudany uplad pliku E2_mod_WELVIZO.part. Kończę pracę...", False), True, True)
             MsgBox(translate("Nieudany uplad pliku E2_mod_WELVIZO.part. Kończę pracę...", False), MsgBoxStyle.Critical, SCmini.tytul_aplikacji)
             Kathrein.logout()
@@ -226,18 +226,18 @@ sprawdz_ip:
 
             Kathrein.logout()
 
-            Dim dodo As String = translate("Instalacja Enigma2 mod WELVIZO na SoftUSB2 zakończona. Uruchom tuner, aby aktywować BootMENU", False) & vbCrLf
+            Dim komunikat As String = translate("Instalacja Enigma2 mod WELVIZO na SoftUSB2 zakończona. Uruchom tuner, aby aktywować BootMENU", False) & vbCrLf
 
-            dodo += vbCrLf & translate("W przypadku problemów z uruchomieniem tunera wyjmij pendrive. Tuner powinien uruchomić się normalnie.", False)
-            dodo += vbCrLf & translate("Gdy BootMENU się nie aktywuje prawdopodobnie nie używasz standardowego U-boota.", False)
-            dodo += vbCrLf & translate("Pamiętaj! Prosząc o pomoc zawsze załączaj plik 'akcje.log'", False)
+            komunikat += vbCrLf & translate("W przypadku problemów z uruchomieniem tunera wyjmij pendrive. Tuner powinien uruchomić się normalnie.", False)
+            komunikat += vbCrLf & translate("Gdy BootMENU się nie aktywuje prawdopodobnie nie używasz standardowego U-boota.", False)
+            komunikat += vbCrLf & translate("Pamiętaj! Prosząc o pomoc zawsze załączaj plik 'akcje.log'", False)
 
             If SCmini.wersja_softu <> "" Then
                 ' Only works while the translated text still contains "Enigma2".
-                dodo = Replace(dodo, "Enigma2", "Enigma2 v." & SCmini.wersja_softu)
+                komunikat = Replace(komunikat, "Enigma2", "Enigma2 v." & SCmini.wersja_softu)
             End If
 
-            MsgBox(dodo, MsgBoxStyle.OkOnly, SCmini.tytul_aplikacji)
+            MsgBox(komunikat, MsgBoxStyle.OkOnly, SCmini.tytul_aplikacji)
 
             SCmini.wyswietl_status(translate("Kończenie...", False), True)
 
