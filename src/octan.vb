@@ -20,12 +20,11 @@ Module OCTAN
         MsgBox("update")
         translated_msgbox("Jeśli masz uruchomioną E2 z pozycji 2 bootmenu, przełącz się na inny soft (np. we flash) i naciśnij OK (UWAGA: pendrive ma być cały czas podłączony)", MsgBoxStyle.OkOnly, SCmini.tytul_aplikacji)
         translated_msgbox("Przełącz tuner w tryb czuwania i naciśnij OK", MsgBoxStyle.OkOnly, SCmini.tytul_aplikacji)
-        Dim saveto As String
         '*************************************************************************
-        Dim typ_obrazu As String = image_2_upload()
+        Dim nazwa_image As String = image_2_upload()
         ' image_2_upload signals cancel with the string "false", in any letter case. Any other
         ' value is used later as the local file to upload.
-        If LCase(typ_obrazu) = "false" Then
+        If LCase(nazwa_image) = "false" Then
             Exit Function
         End If
 
@@ -68,19 +67,19 @@ Module OCTAN
         '*************************************************************************
 
         '*************************************************************************
-        Dim typ_obrazu As String = image_2_upload()
+        Dim nazwa_image As String = image_2_upload()
         ' A "false" result means the user cancelled the image choice. Nothing has been changed on
         ' the receiver yet, so stopping here is harmless.
-        If LCase(typ_obrazu) = "false" Then
+        If LCase(nazwa_image) = "false" Then
             Exit Function
         End If
-        write_log(LANG.translate("Wybrano instalację: ", False) & typ_obrazu, True, True)
+        write_log(LANG.translate("Wybrano instalację: ", False) & nazwa_image, True, True)
         '*************************************************************************
 
         Dim pyt_IP = LANG.translate("Podaj adres IP tunera:", False)
         ' The first pass skips the prompt and tries the address already in SCmini.adres_ip. The
         ' user is asked only if that address does not respond.
-        GoTo Otaguj_IP
+        GoTo Sprawdz_IP
 
 Podaj_ponownie_IP:
         SCmini.adres_ip = answer(pyt_IP, "Konfiguracja PKToolbox", "", "\b(?:\d{1,3}\.){3}\d{1,3}\b")
@@ -92,7 +91,7 @@ Podaj_ponownie_IP:
             Exit Function
         End If
         '***************************************************
-Otaguj_IP:
+Sprawdz_IP:
         If is_Kathrein_alive(SCmini.adres_ip) = False Then GoTo Podaj_ponownie_IP
         '*************************************************************************
         write_log(LANG.translate("Sprawdzanie podanego adresu IP: ", False) & SCmini.adres_ip, True, True)
@@ -129,7 +128,6 @@ Otaguj_IP:
         write_log(LANG.translate("Status podłączenia: ", False) & login, True, True)
         '*************************************************************************
 
-        Dim telnet_data As String = ""
         Dim wynik As String = ""
         wynik = komenda_telnet("ps", octantClient, 0, "")
 
@@ -223,8 +221,7 @@ Otaguj_IP:
         '*************************************************************************************************************************
         ' Uploaduj wszystkie niezbędne pliki
         '*************************************************************************************************************************
-        Dim x As Boolean? = False
-        Dim FTP_mod_zapisany As Boolean? = False
+        Dim FTP_mod_zapisany As Boolean = False
         ' findfs and mkfs.ext3 are uploaded into /var/files and made executable. The directory is
         ' deleted again after unpacking.
         komenda_telnet("mkdir /var/files", octantClient, 0, "")
@@ -248,7 +245,6 @@ Otaguj_IP:
         End If
         komenda_telnet("chmod 755 /var/files/mkfs.ext3", octantClient, 0, "")
 
-Utworz_partycje:
 
         '*************************************************************************************************************
         ' UTWÓRZ NOWĄ TABLICĘ PARTYCJI W /dev/sd*
@@ -300,22 +296,20 @@ Utworz_partycje:
         '**************************************************************************************************************
         ' ZAMONTUJ PARTYCJE P1 JAKO boot, P2 JAKO E2
         '**************************************************************************************************************
-Montuj_partycje:
         ' "/ST*" is expanded by the shell on the receiver. The FTP upload writes to /STORAGE/USB2,
         ' so the pattern has to resolve to that directory for the image to land on partition 2.
         komenda_telnet("mount " & pendrive & "1 /ST*/USB1", octantClient, 0, "")
         komenda_telnet("mount " & pendrive & "2 /ST*/USB2", octantClient, 0, "")
         '**************************************************************************************************
-Montuj_pozostale:
         SCmini.wyswietl_status("Nagrywanie E2 mod WELVIZO", True)
         ' Removes an archive left by an earlier run, so the upload does not meet an existing file.
         komenda_telnet("rm -f /ST*/USB2/E2_mod_WELVIZO.tar.gz", octantClient, 0, "")
-        upload = upload_with_progress("ftp://" + SCmini.adres_ip + "/%2f/STORAGE/USB2/E2_mod_WELVIZO.tar.gz", typ_obrazu, "root", password)
+        upload = upload_with_progress("ftp://" + SCmini.adres_ip + "/%2f/STORAGE/USB2/E2_mod_WELVIZO.tar.gz", nazwa_image, "root", password)
         If upload = False Then
             System.Threading.Thread.Sleep(1000)
             ' After a 1 s pause, the retry uses the same path without the slash after "%2f". A
             ' second failure ends the install.
-            upload = upload_with_progress("ftp://" + SCmini.adres_ip + "/%2fSTORAGE/USB2/E2_mod_WELVIZO.tar.gz", typ_obrazu, "root", password)
+            upload = upload_with_progress("ftp://" + SCmini.adres_ip + "/%2fSTORAGE/USB2/E2_mod_WELVIZO.tar.gz", nazwa_image, "root", password)
             If upload = False Then
                 write_log(LANG.translate("Nieudany uplad pliku E2_mod_WELVIZO.part. Kończę pracę...", False), True, True)
                 MsgBox(LANG.translate("Nieudany uplad pliku E2_mod_WELVIZO.part. Kończę pracę...", False), MsgBoxStyle.Critical, SCmini.tytul_aplikacji)
@@ -328,7 +322,6 @@ Montuj_pozostale:
         '**************************************************************************************************************
         ' WYPAKUJ E2
         '**************************************************************************************************************
-Rozpakuj_E2:
         SCmini.wyswietl_status("Rozpakowywanie E2", True)
         ' This extracts every .gz in USB2, which is why the leftover archive was removed before
         ' uploading.
