@@ -41,11 +41,11 @@ Public Class adv_form
     Private Sub Button_rozpakowanie_e2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button_rozpakowanie_e2.Click
 
         Dim fat As Boolean = False
-        Dim p As MsgBoxResult = MsgBox("Pen sformatowany na EXT3?", MsgBoxStyle.YesNo Or MsgBoxStyle.Question, SCmini.tytul_aplikacji)
+        Dim odp As MsgBoxResult = MsgBox("Pen sformatowany na EXT3?", MsgBoxStyle.YesNo Or MsgBoxStyle.Question, SCmini.tytul_aplikacji)
 
-        If p = MsgBoxResult.No Then
-            p = MsgBox("Pen sformatowany na FAT?", MsgBoxStyle.YesNo Or MsgBoxStyle.Question, SCmini.tytul_aplikacji)
-            If p = MsgBoxResult.No Then
+        If odp = MsgBoxResult.No Then
+            odp = MsgBox("Pen sformatowany na FAT?", MsgBoxStyle.YesNo Or MsgBoxStyle.Question, SCmini.tytul_aplikacji)
+            If odp = MsgBoxResult.No Then
                 write_log(LANG.translate("Wyjście z aplikacji na życzenie użytkownika", False), True, True)
                 Exit Sub
             Else
@@ -111,7 +111,7 @@ Public Class adv_form
                     ip = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SCmini", "IP", Nothing)
                 End If
                 pyt = LANG.translate("Podaj adres IP tunera:", False)
-                '2. od razu sprawdzenie adresu IP
+                'od razu sprawdzenie adresu IP
                 While functions.is_Kathrein_alive(ip) = False
                     ip = functions.answer(pyt, "Konfiguracja PKToolbox", "", "\b(?:\d{1,3}\.){3}\d{1,3}\b")
                     pyt = LANG.translate("Podano błędny adres IP. Spróbuj jeszcze raz, lub zostaw puste pole, aby wyjść z programu:", False) & vbNewLine
@@ -143,17 +143,16 @@ Public Class adv_form
                 Dim l_status As String = tel.Login("root", "kathrein", 350)
                 write_log(LANG.translate("Status podłączenia: ", False) & l_status, True, True)
                 '
-                Dim a As String = ""
-                Dim b As String = ""
+                Dim odpowiedz As String = ""
 
                 Dim mount_jest As Boolean = True
 
-                b = functions.komenda_telnet("ls /tmp/configurator/softusb2", tel, 0, "")
+                odpowiedz = functions.komenda_telnet("ls /tmp/configurator/softusb2", tel, 0, "")
 
                 ' InStr is 1-based and returns 0 when there is no match. A listing containing
                 ' softusb2.sh means the partition is already mounted on /tmp/configurator, and the
                 ' find-and-mount steps are skipped.
-                If InStr(b, "softusb2.sh") > 0 Then
+                If InStr(odpowiedz, "softusb2.sh") > 0 Then
                     SCmini.wyswietl_status("Partycja jest już zamontowana...", True)
                     mount_jest = False
                 End If
@@ -164,7 +163,6 @@ Public Class adv_form
                     SCmini.wyswietl_status("Szukanie partycji UFS910...", True)
 
                     'UPLAD pliku, by znalezc partycje z SoftUSB2
-                    'SECTION upload plikow findfs
                     Dim sukces As Boolean = functions.upload_file_2_kathrein("ftp://" & ip & "/%2ftmp/findfs", userdir & "\files\findfs", "root", "kathrein")
                     If sukces = False Then
                         write_log(LANG.translate("Nieudany uplad pliku findfs. Kończę pracę...", False), True, True)
@@ -176,14 +174,14 @@ Public Class adv_form
                     'ustawienie uprawnien na plik
                     functions.komenda_telnet("chmod 755 /tmp/findfs", tel, 0, "")
 
-                    b = functions.komenda_telnet("/tmp/findfs LABEL=UFS910", tel, 0, "")
+                    odpowiedz = functions.komenda_telnet("/tmp/findfs LABEL=UFS910", tel, 0, "")
 
                     Dim sciezka As String
                     ' The device path runs from the first "/dev/sd" up to the end of that line.
                     ' For example, "/dev/sda1\r\n" leaves "/dev/sda1" once CR and spaces are
                     ' removed.
-                    If InStr(b, "/dev/sd") Then
-                        sciezka = Mid(b, InStr(b, "/dev/sd"))
+                    If InStr(odpowiedz, "/dev/sd") Then
+                        sciezka = Mid(odpowiedz, InStr(odpowiedz, "/dev/sd"))
                         sciezka = Mid(sciezka, 1, InStr(sciezka, vbLf) - 1)
                         sciezka = Replace(sciezka, vbCr, "")
                         sciezka = Replace(sciezka, vbLf, "")
@@ -197,25 +195,25 @@ Public Class adv_form
                     End If
 
                     ' The helper is removed once the device is known.
-                    b = functions.komenda_telnet("rm -f /tmp/findfs", tel, 0, "")
+                    odpowiedz = functions.komenda_telnet("rm -f /tmp/findfs", tel, 0, "")
 
                     SCmini.wyswietl_status("Montowanie partycji...", True)
 
-                    b = functions.komenda_telnet("mkdir /tmp/configurator", tel, 0, "")
+                    odpowiedz = functions.komenda_telnet("mkdir /tmp/configurator", tel, 0, "")
                     ' The mount type comes from the filesystem answer at the start, so that answer
                     ' must match how the stick is formatted.
                     If fat = True Then
-                        b = functions.komenda_telnet("mount " & sciezka & " /tmp/configurator -t vfat", tel, 0, "")
+                        odpowiedz = functions.komenda_telnet("mount " & sciezka & " /tmp/configurator -t vfat", tel, 0, "")
                     Else
-                        b = functions.komenda_telnet("mount " & sciezka & " /tmp/configurator -t ext3", tel, 0, "")
+                        odpowiedz = functions.komenda_telnet("mount " & sciezka & " /tmp/configurator -t ext3", tel, 0, "")
                     End If
 
                 End If
 
-                b = functions.komenda_telnet("ls /tmp/configurator", tel, 0, "")
+                odpowiedz = functions.komenda_telnet("ls /tmp/configurator", tel, 0, "")
                 ' The mount counts as successful only if the listing shows "images". That
                 ' directory is also where the new image is written below.
-                If InStr(b, "images") < 1 Then
+                If InStr(odpowiedz, "images") < 1 Then
                     translated_msgbox("Błąd montowania urządzenia. Kończę pracę...", MsgBoxStyle.Exclamation, SCmini.tytul_aplikacji)
                     tel.logout()
                     Exit Sub
@@ -229,9 +227,8 @@ Public Class adv_form
                     Exit Sub
                 End If
 
-                'SECTION upload
-                Dim s As Boolean = functions.upload_with_progress("ftp://" & ip & "/%2ftmp/configurator/archives/tmp.tar.gz", sciezka_plik, "root", "kathrein")
-                If s = False Then
+                Dim is_uploaded As Boolean = functions.upload_with_progress("ftp://" & ip & "/%2ftmp/configurator/archives/tmp.tar.gz", sciezka_plik, "root", "kathrein")
+                If is_uploaded = False Then
                     write_log(LANG.translate("Nieudany uplad pliku tar.gz. Kończę pracę...", False), True, True)
                     MsgBox(LANG.translate("Nieudany uplad pliku tar.gz. Kończę pracę...", False), MsgBoxStyle.Critical, SCmini.tytul_aplikacji)
                     tel.logout()
@@ -259,14 +256,14 @@ Public Class adv_form
                 SCmini.wyswietl_status("Tworzenie image softusb2...", True)
                 ' The script is called with paths relative to this directory, so the cd must come
                 ' first.
-                b = functions.komenda_telnet("cd /tmp/configurator/softusb2", tel, 0, "")
+                odpowiedz = functions.komenda_telnet("cd /tmp/configurator/softusb2", tel, 0, "")
                 ' Each single quote in the image name becomes '\'' so the name stays one shell
                 ' argument. For example, O'Neil is sent as 'O'\''Neil'. The longer wait of 180 is
                 ' given for the image build.
-                b = functions.komenda_telnet("./softusb2.sh mkimage ../archives/tmp.tar.gz '../images/" & Replace(nazwa_image, "'", "'\''") & "' " & wielkosc_image, tel, 180, "Tworzę image")
+                odpowiedz = functions.komenda_telnet("./softusb2.sh mkimage ../archives/tmp.tar.gz '../images/" & Replace(nazwa_image, "'", "'\''") & "' " & wielkosc_image, tel, 180, "Tworzę image")
 
                 'kasowanie uploadu archiwum bootdir
-                b = functions.komenda_telnet("rm -f /tmp/configurator/archives/tmp.tar.gz", tel, 0, "")
+                odpowiedz = functions.komenda_telnet("rm -f /tmp/configurator/archives/tmp.tar.gz", tel, 0, "")
 
                 'wylogowanie
                 tel.logout()
@@ -294,8 +291,8 @@ Public Class adv_form
     ''' here the partition is always mounted as ext3.
     ''' </summary>
     Private Sub Buttonkopia_partycji_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        Dim m As MsgBoxResult = MsgBox("Czy chcesz zrobić backup całego pen-a z instalacją SoftUSB2?", MsgBoxStyle.YesNo Or MsgBoxStyle.Question, "Instalacja E2")
-        If m = MsgBoxResult.Yes Then
+        Dim odp As MsgBoxResult = MsgBox("Czy chcesz zrobić backup całego pen-a z instalacją SoftUSB2?", MsgBoxStyle.YesNo Or MsgBoxStyle.Question, "Instalacja E2")
+        If odp = MsgBoxResult.Yes Then
 
             Dim ip As String = ""
             Dim pyt As String
@@ -307,7 +304,7 @@ Public Class adv_form
                 ip = My.Computer.Registry.GetValue("HKEY_CURRENT_USER\SCmini", "IP", Nothing)
             End If
             pyt = LANG.translate("Podaj adres IP tunera:", False)
-            '2. od razu sprawdzenie adresu IP
+            'od razu sprawdzenie adresu IP
             While functions.is_Kathrein_alive(ip) = False
                 ip = functions.answer(pyt, "Konfiguracja PKToolbox", "", "\b(?:\d{1,3}\.){3}\d{1,3}\b")
                 pyt = LANG.translate("Podano błędny adres IP. Spróbuj jeszcze raz, lub zostaw puste pole, aby wyjść z programu:", False) & vbNewLine
@@ -336,14 +333,13 @@ Public Class adv_form
             Dim l_status As String = tel.Login("root", "kathrein", 350)
             write_log(LANG.translate("Status podłączenia: ", False) & l_status, True, True)
             '
-            Dim a As String = ""
-            Dim b As String = ""
+            Dim odpowiedz As String = ""
 
             Dim mount_jest As Boolean = True
 
-            b = functions.komenda_telnet("ls /tmp/configurator/softusb2", tel, 0, "")
+            odpowiedz = functions.komenda_telnet("ls /tmp/configurator/softusb2", tel, 0, "")
 
-            If InStr(b, "softusb2.sh") > 0 Then
+            If InStr(odpowiedz, "softusb2.sh") > 0 Then
                 SCmini.wyswietl_status("Partycja jest już zamontowana...", True)
                 mount_jest = False
             End If
@@ -354,7 +350,6 @@ Public Class adv_form
                 SCmini.wyswietl_status("Szukanie partycji UFS910...", True)
 
                 'UPLAD pliku, by znalezc partycje z SoftUSB2
-                'SECTION upload plikow findfs
                 Dim sukces As Boolean = functions.upload_file_2_kathrein("ftp://" & ip & "/%2ftmp/findfs", userdir & "\files\findfs", "root", "kathrein")
                 If sukces = False Then
                     write_log(LANG.translate("Nieudany uplad pliku findfs. Kończę pracę...", False), True, True)
@@ -366,11 +361,11 @@ Public Class adv_form
                 'ustawienie uprawnien na plik
                 functions.komenda_telnet("chmod 755 /tmp/findfs", tel, 0, "")
 
-                b = functions.komenda_telnet("/tmp/findfs LABEL=UFS910", tel, 0, "")
+                odpowiedz = functions.komenda_telnet("/tmp/findfs LABEL=UFS910", tel, 0, "")
 
                 Dim sciezka As String
-                If InStr(b, "/dev/sd") Then
-                    sciezka = Mid(b, InStr(b, "/dev/sd"))
+                If InStr(odpowiedz, "/dev/sd") Then
+                    sciezka = Mid(odpowiedz, InStr(odpowiedz, "/dev/sd"))
                     sciezka = Mid(sciezka, 1, InStr(sciezka, vbLf) - 1)
                     sciezka = Replace(sciezka, vbCr, "")
                     sciezka = Replace(sciezka, vbLf, "")
@@ -383,24 +378,24 @@ Public Class adv_form
                     Exit Sub
                 End If
 
-                b = functions.komenda_telnet("rm -f /tmp/findfs", tel, 0, "")
+                odpowiedz = functions.komenda_telnet("rm -f /tmp/findfs", tel, 0, "")
 
                 SCmini.wyswietl_status("Montowanie partycji...", True)
 
-                b = functions.komenda_telnet("mkdir /tmp/configurator", tel, 0, "")
-                b = functions.komenda_telnet("mount " & sciezka & " /tmp/configurator -t ext3", tel, 0, "")
+                odpowiedz = functions.komenda_telnet("mkdir /tmp/configurator", tel, 0, "")
+                odpowiedz = functions.komenda_telnet("mount " & sciezka & " /tmp/configurator -t ext3", tel, 0, "")
 
             End If
 
-            b = functions.komenda_telnet("ls /tmp/configurator", tel, 0, "")
-            If InStr(b, "images") < 1 Then
+            odpowiedz = functions.komenda_telnet("ls /tmp/configurator", tel, 0, "")
+            If InStr(odpowiedz, "images") < 1 Then
                 translated_msgbox("Błąd montowania urządzenia. Kończę pracę...", MsgBoxStyle.Exclamation, SCmini.tytul_aplikacji)
                 tel.logout()
                 Exit Sub
             End If
 
             SCmini.wyswietl_status("Backup partycji...", True)
-            b = functions.komenda_telnet("tar -czf /tmp/partition_backup.tar.gz -C /tmp/configurator .", tel, 0, "")
+            odpowiedz = functions.komenda_telnet("tar -czf /tmp/partition_backup.tar.gz -C /tmp/configurator .", tel, 0, "")
             tel.logout()
             MsgBox("teraz download do komputera")
 
