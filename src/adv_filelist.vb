@@ -66,7 +66,6 @@ Public Class adv_filelist
             Dim objTelnet As New MinimalisticTelnet.TelnetConnection(ip, 23)
             Dim LoginResponse As String
             LoginResponse = objTelnet.Login("root", "<password>", 350)
-            Dim aa As String = ""
             Dim readinfo As String = ""
             ' Quotes in the name become '\'' so the whole path stays one single-quoted shell
             ' argument. Removing the tag from "<UFS910>/archives/a.tgz" gives
@@ -110,10 +109,7 @@ Public Class adv_filelist
         LoginResponse = objTelnet.Login("root", "<password>", 350)
         write_log(translate("Status podłączenia: ", False) & LoginResponse, True, True)
         '''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
-        Dim aa As String = ""
-        Dim readinfo As String = ""
-
-        Dim a() As String ' nazwy plikow
+        Dim nazwy() As String
         Dim temp_readinfo As String
         Dim i As Integer
         BootMenu.status.Text = "Pobieram listę plików..."
@@ -125,23 +121,23 @@ Public Class adv_filelist
             '''''' plugiiny
 
             temp_readinfo = komenda_telnet("ls -1 /tmp/configurator/", objTelnet, 0, "")
-            a = Split(temp_readinfo, vbNewLine, , CompareMethod.Binary)
+            nazwy = Split(temp_readinfo, vbNewLine, , CompareMethod.Binary)
             ' Skips the first and last line of the reply. With four lines, only indexes 1 and 2
             ' are added, and fewer than three lines add nothing.
-            For i = 1 To a.Length - 2
-                ListBoxcleainingitems.Items.Add("<UFS910>" & "/" & a(i))
+            For i = 1 To nazwy.Length - 2
+                ListBoxcleainingitems.Items.Add("<UFS910>" & "/" & nazwy(i))
             Next
 
             temp_readinfo = komenda_telnet("ls -1 /tmp/configurator/archives", objTelnet, 0, "")
-            a = Split(temp_readinfo, vbNewLine, , CompareMethod.Binary)
-            For i = 1 To a.Length - 2
-                ListBoxcleainingitems.Items.Add("<UFS910>" & "/archives/" & a(i))
+            nazwy = Split(temp_readinfo, vbNewLine, , CompareMethod.Binary)
+            For i = 1 To nazwy.Length - 2
+                ListBoxcleainingitems.Items.Add("<UFS910>" & "/archives/" & nazwy(i))
             Next
 
             temp_readinfo = komenda_telnet("ls -1 /tmp/configurator/images", objTelnet, 0, "")
-            a = Split(temp_readinfo, vbNewLine, , CompareMethod.Binary)
-            For i = 1 To a.Length - 2
-                ListBoxcleainingitems.Items.Add("<UFS910>" & "/images/" & a(i))
+            nazwy = Split(temp_readinfo, vbNewLine, , CompareMethod.Binary)
+            For i = 1 To nazwy.Length - 2
+                ListBoxcleainingitems.Items.Add("<UFS910>" & "/images/" & nazwy(i))
             Next
 
             ''''''''''''''''''''''''
@@ -150,10 +146,10 @@ Public Class adv_filelist
         If adv_backup_restore.Visible = True Then
 
             temp_readinfo = komenda_telnet("ls -1 /tmp/configurator/backup/", objTelnet, 0, "")
-            a = Split(temp_readinfo, vbNewLine, , CompareMethod.Binary)
+            nazwy = Split(temp_readinfo, vbNewLine, , CompareMethod.Binary)
 
-            For i = 1 To a.Length - 2
-                ListBoxcleainingitems.Items.Add("<UFS910>" & "/backup/" & a(i))
+            For i = 1 To nazwy.Length - 2
+                ListBoxcleainingitems.Items.Add("<UFS910>" & "/backup/" & nazwy(i))
             Next
 
 
