@@ -130,8 +130,8 @@ Public Class FormMTC
                 Application.DoEvents()
                 ' "%2f" makes the FTP path absolute (/tmp/findfs) instead of relative to the login
                 ' directory.
-                Dim test As Boolean = upload_file_2_kathrein("ftp://" & my_ip & "/%2ftmp/findfs", sciezka & "\files\findfs", "root", "<password>")
-                If test = False Then
+                Dim is_uploaded As Boolean = upload_file_2_kathrein("ftp://" & my_ip & "/%2ftmp/findfs", sciezka & "\files\findfs", "root", "<password>")
+                If is_uploaded = False Then
                     write_log(LANG.translate("Nieudany uplad pliku findfs. Kończę pracę...", False), True, True)
                     MsgBox(LANG.translate("Nieudany uplad pliku findfs. Kończę pracę...", False), MsgBoxStyle.Critical, SCmini.tytul_aplikacji)
                     Exit Sub
