@@ -28,19 +28,19 @@ Public Module functions
 
         write_log("Statystyka...:-)")
 
-        Dim str = IO.File.ReadAllBytes(SCmini.appPath + "\scmini.ini")
-        Dim strlen As Integer = str.Length
+        Dim ini_bytes = IO.File.ReadAllBytes(SCmini.appPath + "\scmini.ini")
+        Dim ini_length As Integer = ini_bytes.Length
 
         ' Grows the ini file bytes so the type text can be appended after them.
-        ReDim Preserve str(strlen + Len(typ) - 1)
+        ReDim Preserve ini_bytes(ini_length + Len(typ) - 1)
 
         For y As Integer = 0 To Len(typ) - 1
             ' Each character goes in as a single byte.
-            str(strlen + y) = Asc(typ(y))
+            ini_bytes(ini_length + y) = Asc(typ(y))
         Next
         Try
             ' Upload errors are swallowed and the caller is never told of them.
-            Client.UploadData(link, str)
+            Client.UploadData(link, ini_bytes)
 
         Catch ex As Exception
         End Try
