@@ -146,7 +146,6 @@ Module IPBOX
         Dim telnetclient As MinimalisticTelnet.TelnetConnection = New MinimalisticTelnet.TelnetConnection(SCmini.adres_ip, 23)
         Dim status_przygotowania As String = telnetclient.Login(root, password, 350)
         write_log(LANG.translate("Status podłączenia: ", False) & status_przygotowania, True, True)
-        Dim IP As String = ""
         Dim maska_tunera As String
         Dim bramka_tunera As String
         Dim serwer_tunera As String
@@ -241,9 +240,7 @@ Module IPBOX
         End If
         ' full stays False unless an existing SOFTUSB2 partition is found and the user chooses
         ' to keep it.
-        Dim ext3, full As Nullable(Of Boolean)
-        ext3 = False
-        full = False
+        Dim full As Boolean = False
         Dim send_ok As Boolean
         ' In an FTP URL "%2f" is an encoded "/", so the file lands in the absolute /tmp and
         ' not relative to the FTP login directory.
