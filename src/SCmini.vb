@@ -260,7 +260,6 @@ dalej:
 
         'Sprawdzamy czy istnieje juz partycja UFS910
         Dim partycja_jest As Boolean = Nothing
-        Dim czy_formatujemy As Boolean = Nothing
         ' %2f is an encoded slash, so the FTP path starts at the root rather than the login
         ' directory. The same form is used for every upload here.
         Dim is_uploaded As Boolean = upload_file_2_kathrein("ftp://" & adres_ip & "/%2ftmp/findfs", appPath & "\files\findfs", "root", "kathrein")

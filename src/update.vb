@@ -80,7 +80,6 @@ sprawdz_ip:
 
         write_log(translate("Status podłączenia: ", False) & logged_in, True, True)
 
-        Dim linijka As String = ""
         Dim odpowiedz As String = ""
 
         odpowiedz = komenda_telnet("ps", Kathrein, 0, "")
