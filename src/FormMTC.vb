@@ -82,10 +82,8 @@ Public Class FormMTC
         End If
     End Sub
     Private Sub Buttonexitmtc_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Buttonexitmtc.Click
+        ' logout sends "exit", waits for it to go out and closes the connection.
         telnetclient.logout()
-        ' logout sends "exit" and closes the connection; a moment more passes before the form
-        ' is disposed.
-        Threading.Thread.Sleep(100)
         Me.Close()
         Me.Dispose()
     End Sub
